@@ -1,0 +1,778 @@
+Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
+
+Imports System.Text
+
+
+Partial Friend Class cSVGImport
+
+
+    '******************************************************************************************
+    '*** Import SVG path **********************************************************************
+    Private Function ImportPathToAvax(ByVal sPath As String, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double) As Integer()
+        Dim iToken As Short
+        Dim CountElement As Integer
+        Dim pNumerElement As Integer
+        Dim sToken() As String
+        Dim rx, ry, cx, cy, tmpX, tmpY, radius As Double
+        Dim cpX As Double, cpY As Double
+        Dim V() As Byte
+        Dim SegmentPath(,) As Short
+        Dim iCount As Integer
+        Dim s As String
+        Dim sLeft As String
+        Dim Px() As Double, Py() As Double
+        Dim k As Integer
+        Dim Ciclesector As Integer
+        Dim h() As Integer
+        Dim fClose As Integer
+
+        Dim ArX() As Double
+        Dim ArY() As Double
+        Dim ArZ() As Double
+        Dim ArcSegment As Integer
+        Dim pxV() As Double, pyV() As Double
+
+        Dim ln As Integer
+        Dim dblLineWidth As Double = 100
+        ' Slot 0 of h stays unused, and shape handles start at index 1. An empty path returns
+        ' Nothing.
+        ReDim h(0)
+        On Error GoTo err_
+        If Len(sPath) = 0 Then Exit Function
+
+        Ciclesector = c_CircleSectors
+        ReDim Px(1000)
+        ReDim Py(1000)
+        s = " "
+        V = System.Text.Encoding.Default.GetBytes(sPath)
+        ReDim SegmentPath(1, Len(sPath))
+
+
+        For ln = 0 To UBound(V)
+            Select Case V(ln)
+                ' These are the ASCII codes of the path command letters A C H L M Q S T V Z and
+                ' their lowercase forms. Every other byte belongs to a command's arguments.
+                Case 65, 67, 72, 76, 77, 81, 83, 84, 86, 90, 97, 99, 104, 108, 109, 113, 115, 116, 118, 122
+
+                    iCount += 1
+                    ' Row 0 holds the 1-based position of the command letter in sPath (V is
+                    ' 0-based, Mid is 1-based), and row 1 holds its ASCII code. Slot 0 is unused.
+                    SegmentPath(0, iCount) = ln + 1
+                    SegmentPath(1, iCount) = V(ln)
+
+                Case Else
+            End Select
+
+        Next
+
+        ReDim Preserve SegmentPath(1, iCount)
+        For ln = 1 To iCount
+
+            If ln <> iCount Then
+                ' Takes the text between this command letter and the next one. For "M10 20L30 40",
+                ' M is at 1 and L at 7, so Mid(sPath, 2, 5) gives "10 20".
+                sLeft = Trim(Mid$(sPath, SegmentPath(0, ln) + 1, SegmentPath(0, ln + 1) - SegmentPath(0, ln) - 1))
+            Else
+                sLeft = Trim(Mid$(sPath, SegmentPath(0, ln) + 1, Len(sPath) - SegmentPath(0, ln)))
+            End If
+            ' ------------------------------
+            ' Replace all commas with spaces.
+            Replacement(sLeft, ",", s)
+            ' Splits signs off numbers so "10-20" becomes two tokens; "10,-20" first turns into
+            ' "10  -20" and the next line collapses it back to one space.
+            Replacement(sLeft, "-", s & "-")
+            Replacement(sLeft, "  -", s & "-")
+            ' Undoes the split for exponents, so "1e-5", which became "1e -5" above, is read as
+            ' one number again.
+            Replacement(sLeft, "e ", "e")
+            Replacement(sLeft, "E ", "E")
+
+            sLeft = Trim(sLeft)
+
+            Select Case SegmentPath(1, ln)
+                Case 76, 77
+                    'L -lineto
+                    'Draws a line from the current point to the given (x,y) coordinate, which becomes the new current point.
+                    'A second moveto in the middle of a path is implicitly a lineto command. Implicit lineto commands are also created when the coordinate list for a moveto command contains more than one coordinate.
+                    CountElement = GetToken(sLeft, sToken, s)
+                    ' A moveto while points are pending ends the current subpath. Those points are
+                    ' converted with ToAvaxX/Y and stored as a separate shape before the new
+                    ' subpath starts.
+                    If SegmentPath(1, ln) = 77 And iToken > 0 Then
+
+                        For pNumerElement = 1 To iToken
+                            Px(pNumerElement) = ToAvaxX(Px(pNumerElement))
+                            Py(pNumerElement) = ToAvaxY(Py(pNumerElement))
+                        Next
+                        ReDim Preserve h(UBound(h) + 1)
+                        h(UBound(h)) = ImportShapeToAvax(Px, Py, FillRGB, fClose, StrokeRGB, StrokeWidth, iStyle, dblLineWidth, mat2d)
+
+                        iToken = 0
+                        ReDim Px(1000)
+                        ReDim Py(1000)
+                    End If
+
+                    ' With an odd number of values, only the first pair is kept, or nothing if
+                    ' there is a single value. For example, 5 values keep 1 pair and 1 value keeps
+                    ' none.
+                    If CountElement Mod 2 <> 0 Then
+                        If CountElement > 2 Then
+                            CountElement = 2
+                        Else
+                            CountElement = 0
+                        End If
+                    End If
+
+                    For pNumerElement = 1 To CountElement Step 2
+                        tmpX = SVGValX(sToken(pNumerElement))
+                        tmpY = SVGValY(sToken(pNumerElement + 1))
+                        iToken = iToken + 1
+
+                        If iToken > 1000 Then ReDim Preserve Px(iToken)
+                        ReDim Preserve Py(iToken)
+
+                        Px(iToken) = tmpX
+                        Py(iToken) = tmpY
+                    Next
+
+                Case 108, 109
+                    'l lineto
+                    'Draws a line from the current point to the given (x,y) coordinate, which becomes the new current point.
+                    'A second moveto in the middle of a path is implicitly a lineto command. Implicit lineto commands are also created when the coordinate list for a moveto command contains more than one coordinate.
+                    CountElement = GetToken(sLeft, sToken, s)
+
+                    If CountElement Mod 2 <> 0 Then
+                        If CountElement > 2 Then
+                            CountElement = 2
+                        Else
+                            CountElement = 0
+                        End If
+                    End If
+
+                    For pNumerElement = 1 To CountElement Step 2
+                        ' Relative commands add to tmpX/tmpY, the current point in SVG units. It
+                        ' carries across commands and subpaths and starts at 0.
+                        tmpX = tmpX + SVGValX(sToken(pNumerElement))
+                        tmpY = tmpY + SVGValY(sToken(pNumerElement + 1))
+                        iToken = iToken + 1
+
+                        If iToken > 1000 Then ReDim Preserve Px(iToken)
+                        ReDim Preserve Py(iToken)
+
+                        Px(iToken) = tmpX
+                        Py(iToken) = tmpY
+                    Next
+
+                Case 72, 104
+                    'H - horizontial lineto
+                    'Draws a horizontal line from the current point (cpx, cpy) to (x, cpy). Multiple x values can be provided (although usually this doesn't make sense). As with L, relative H moves the point by x.
+                    CountElement = GetToken(sLeft, sToken, s)
+
+                    For pNumerElement = 1 To CountElement
+
+                        ' H changes only x and V changes only y. The other coordinate is kept from
+                        ' the current point.
+                        If SegmentPath(1, ln) = 72 Then
+                            tmpX = SVGValX(sToken(pNumerElement))
+                        Else
+                            tmpX = tmpX + SVGValX(sToken(pNumerElement))
+                        End If
+
+                        iToken = iToken + 1
+
+                        If iToken > 1000 Then ReDim Preserve Px(iToken)
+                        ReDim Preserve Py(iToken)
+
+                        Px(iToken) = tmpX
+                        Py(iToken) = tmpY
+                    Next
+
+                Case 86, 118
+                    'V - vertical lineto
+                    'Draws a vertical line from the current point (cpx, cpy) to (cpx, y). Multiple y values can be provided. As with L, relative V moves the point by y.
+                    CountElement = GetToken(sLeft, sToken, s)
+
+                    For pNumerElement = 1 To CountElement
+
+                        If SegmentPath(1, ln) = 86 Then
+                            tmpY = SVGValY(sToken(pNumerElement))
+                        Else
+                            tmpY = tmpY + SVGValY(sToken(pNumerElement))
+                        End If
+
+                        iToken = iToken + 1
+
+                        If iToken > 1000 Then ReDim Preserve Px(iToken)
+                        ReDim Preserve Py(iToken)
+
+                        Px(iToken) = tmpX
+                        Py(iToken) = tmpY
+                    Next
+
+                Case 65, 97
+                    'A - elliptical arc
+                    'Draws an elliptical arc from the current point to (x, y). The size and orientation of the ellipse are defined by two radii (rx, ry) and an x-axis-rotation, which indicates how the ellipse as a whole is rotated relative to the current coordinate system. The center (cx, cy) of the ellipse is calculated automatically to satisfy the constraints imposed by the other parameters. large-arc-flag and sweep-flag contribute to the automatic calculations and help determine how the arc is drawn.
+                    CountElement = GetToken(sLeft, sToken, s)
+
+                    ' An arc needs 7 values: rx ry rotation large-arc sweep x y. With a count that
+                    ' is not a multiple of 7, only the first 7 are used, or none if there are
+                    ' fewer.
+                    If CountElement Mod 7 <> 0 Then
+                        If CountElement > 7 Then
+                            CountElement = 7
+                        Else
+                            CountElement = 0
+                        End If
+                    End If
+
+                    For pNumerElement = 1 To CountElement Step 7
+
+
+                        ' Only arcs with equal, nonzero radii and zero rotation are approximated
+                        ' by points. Any other arc appends one point at tmpX, tmpY.
+                        If Val(sToken(1)) = Val(sToken(2)) And Val(sToken(1)) <> 0 And Val(sToken(3)) = 0 Then
+                            'building a circle
+                            cpX = tmpX
+                            cpY = tmpY
+
+                            'X and y coordinates to define the endpoint of the path segment.
+                            If SegmentPath(1, ln) = 65 Then
+                                cx = SVGValX(sToken(6))
+                                cy = SVGValY(sToken(7))
+                            Else
+                                cx = tmpX + SVGValX(sToken(6))
+                                cy = tmpY + SVGValY(sToken(7))
+                            End If
+
+                            tmpX = cx
+                            tmpY = cy
+
+                            ' Here (rx, ry) is a point, not the radii. It is a corner of the box
+                            ' spanned by the start and end points, picked by token 4, the
+                            ' large-arc flag in SVG argument order.
+                            If sToken(4) = 1 Then
+                                rx = cx
+                                ry = cpY
+
+                            Else
+                                rx = cpX
+                                ry = cy
+                            End If
+
+                            ' The radius is the distance from the end point to that corner, which
+                            ' is the x or y offset. Start (0,0), end (10,10) and flag 1 give
+                            ' corner (10,0) and radius 10.
+                            oMath1.Distance(cx, cy, rx, ry, radius)
+                            Dim LenArc As Double
+                            If ArcSegmentsLength <> 0 Then
+                                LenArc = 6.28385308 * radius
+                                ' Sector count is the circle length divided by ArcSegmentsLength,
+                                ' clamped to the min/max. Radius 10 with segment length 2 gives
+                                ' about 62.8 / 2, so 31 sectors. When ArcSegmentsLength is 0, the
+                                ' default c_CircleSectors is kept.
+                                Ciclesector = Int(LenArc / ArcSegmentsLength)
+                                If Ciclesector < c_MinCircleSectors Then Ciclesector = c_MinCircleSectors
+                                If Ciclesector > c_MaxCircleSectors Then Ciclesector = c_MaxCircleSectors
+                            End If
+
+
+                            If oMath1.GetArcVertices(cx, cy, cpX, cpY, rx, ry, Ciclesector, ArX, ArY, ArZ, True) Then
+
+                                ' Arc vertices are appended in reverse order, and the last vertex
+                                ' is skipped.
+                                For ArcSegment = UBound(ArX) - 1 To 1 Step -1
+                                    iToken = iToken + 1
+                                    If iToken > 1000 Then ReDim Preserve Px(iToken)
+                                    ReDim Preserve Py(iToken)
+                                    Px(iToken) = ArX(ArcSegment)
+                                    Py(iToken) = ArY(ArcSegment)
+
+
+                                Next
+                            End If
+
+                        Else
+                            iToken = iToken + 1
+
+                            If iToken > 1000 Then ReDim Preserve Px(iToken)
+                            ReDim Preserve Py(iToken)
+
+                            Px(iToken) = tmpX
+                            Py(iToken) = tmpY
+                        End If
+
+
+                    Next pNumerElement
+                Case 67, 99
+                    'C - curve command
+                    'Draws a cubic Bezier curve from the current point to (x,y) using (x1,y1) as the control point at the beginning of the curve and (x2,y2) as the control point at the end of the curve.
+                    CountElement = GetToken(sLeft, sToken, s)
+
+                    ReDim pxV(CInt(CountElement / 2))
+                    ReDim pyV(CInt(CountElement / 2))
+                    k = 0
+                    For pNumerElement = 1 To CountElement Step 2
+                        k = k + 1
+                        ' Curve coordinates are read with Val, without the SVGValX conversion used
+                        ' by the other commands.
+                        pxV(k) = Val(sToken(pNumerElement))
+                        pyV(k) = Val(sToken(pNumerElement + 1))
+
+                    Next
+                    If CulbeVertices(AvaxPolylineType.Bezier_pt, pxV, pyV, ArX, ArY, ArZ, avIndex) = True Then
+
+
+                        CountElement = UBound(ArX)
+
+                        ' If the curve ends on its first vertex, that vertex is dropped so the
+                        ' point list does not repeat it.
+                        If ArX(UBound(ArX)) = ArX(1) And ArY(UBound(ArY)) = ArY(1) Then
+                            CountElement = CountElement - 1
+                        End If
+
+                        For pNumerElement = 1 To CountElement
+
+                            iToken = iToken + 1
+
+                            If iToken > 1000 Then
+                                ReDim Preserve Px(iToken)
+                                ReDim Preserve Py(iToken)
+                            End If
+                            Px(iToken) = ArX(pNumerElement)
+                            Py(iToken) = ArY(pNumerElement)
+
+                        Next
+                    End If
+
+                Case 81, 113 '"Q"
+                    'Q - quadratic curve command
+                    'Draws a quadratic Bezier curve from the current point to (x,y) using (x1,y1) as the control point.
+
+                Case 84, 116 '"t"
+                    'T - smooth quadratic curve command
+                    'Draws a quadratic Bezier curve from the current point to (x,y). The control point is assumed to be the reflection of the control point on the previous command relative to the current point. (If there is no previous command or if the previous command was not a Q, q, T or t, assume the control point is coincident with the current point.)
+                    '"T" = absolute
+                    '"t" = relative
+
+                Case 83, 115 ' s 
+                    'S - smooth curve command
+                    'Draws a cubic Bezier curve from the current point to (x,y). The first control point is assumed to be the reflection of the second control point on the previous command relative to the current point. (If there is no previous command or if the previous command was not an C, c, S or s, assume the first control point is coincident with the current point.) (x2,y2) is the second control point (i.e., the control point at the end of the curve).
+                    '"S" = absolute
+                    '"s" = relative
+                Case 90, 122
+                    'Z and z - closepath command
+                    'Connects the current point with the initial point of the current subpath, closing the current subpath
+                    If iToken > 0 Then
+                        ' After closing, the current point returns to the subpath start, so a
+                        ' relative command that follows measures from there. Px(1) is still in SVG
+                        ' units at this point.
+                        tmpX = Px(1)
+                        tmpY = Py(1)
+
+                        iToken = iToken + 1
+                        If iToken > 1000 Then ReDim Preserve Px(iToken)
+                        ReDim Preserve Py(iToken)
+                        Px(iToken) = tmpX
+                        Py(iToken) = tmpY
+                        ' Appends the start point to close the ring, then stores the subpath as a
+                        ' shape and resets iToken and Px/Py.
+                        GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
+                    End If
+                Case Else
+            End Select
+        Next ln
+
+
+        ' Flushes points left after the last Z or M. It does nothing when none remain.
+        GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
+        ImportPathToAvax = VB6.CopyArray(h)
+        Exit Function
+err_:
+        Resume Next
+    End Function
+
+    Private Function CulbeVertices(ByRef PolylineType As AvaxPolylineType, ByRef pxV() As Double, ByRef pyV() As Double, ByRef xV() As Double, ByRef yV() As Double, ByRef zV() As Double, ByRef mIndex As Integer) As Boolean
+
+    End Function
+
+    Private Sub GS_Lab_AddPath(ByRef iPoint As Short, ByRef Px() As Double, ByRef Py() As Double, ByRef h() As Integer, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double)
+        Dim i As Integer
+        Dim dblWidth As Double = 100
+        Dim fClose As Integer
+
+        If iPoint > 0 Then
+
+            ' Trims the arrays to exactly iPoint points, so the shape gets no trailing unused
+            ' slots. The conversion to Avax coordinates happens in place.
+            ReDim Preserve Px(iPoint)
+            ReDim Preserve Py(iPoint)
+            For i = 1 To iPoint
+
+                Px(i) = ToAvaxX(Px(i))
+                Py(i) = ToAvaxY(Py(i))
+            Next
+
+            ReDim Preserve h(UBound(h) + 1)
+            h(UBound(h)) = ImportShapeToAvax(Px, Py, FillRGB, fClose, StrokeRGB, StrokeWidth, iStyle, dblWidth, mat2d)
+
+
+            ' iPoint and the arrays are ByRef, so this resets the caller's point count and buffers
+            ' for the next subpath.
+            iPoint = 0
+
+            ReDim Px(1000)
+            ReDim Py(1000)
+        End If
+    End Sub
+    Private Function GetFillPatternId(ByVal sString As String) As Integer
+        Dim i, i2 As Integer
+        i = InStr(sString.ToLower, "url(#")
+
+        ' Only a value that starts with "url(#" names a pattern. The id runs up to the first ")",
+        ' so "url(#p1)" gives "p1".
+        If i = 1 Then
+            i2 = InStr(i + 1, sString.ToLower, ")")
+            If i2 Then
+                Dim aa As String
+                aa = Mid(sString, i + Len("url(#"), i2 - (i + Len("url(#")))
+                GetFillPatternId = PatternExist(aa)
+
+            End If
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Returns the 1-based position of the first matching id in sDefsIds, or 0 if none matches.
+    ''' Slot 0 is never checked.
+    ''' </summary>
+    Private Function PatternExist(ByVal PatId As String) As Integer
+        Dim j As Integer
+        PatternExist = 0
+        For j = 1 To UBound(sDefsIds)
+            If PatId = sDefsIds(j) Then
+                PatternExist = j
+                Exit Function
+            End If
+
+        Next
+
+    End Function
+
+    Private Function GetStyle(ByVal sStyle As String, ByRef FillRGB As Integer, ByRef FillPattern As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByRef FontSize As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikethrough As Boolean, ByRef TextFontNumber As Short, Optional ByRef fBoldChanged As Boolean = False, Optional ByRef fItalicChanged As Boolean = False, Optional ByRef fUnderlineChanged As Boolean = False, Optional ByRef fStrikethroughChanged As Boolean = False, Optional ByRef fTextSpan As Boolean = False) As Boolean
+        GetStyle = False
+        ' The whole style is lowercased, and ";" is appended so the last property also finds its
+        ' terminator. Only the first occurrence of each property is read.
+        sStyle = Trim(LCase(sStyle))
+        ' Returns False only for an empty style. Outputs then keep their incoming values.
+        If Len(sStyle) = 0 Then Exit Function
+        Dim s As String
+        Dim i As Short
+
+        sStyle = sStyle & ";"
+
+
+        Dim sSearch As String
+        Dim i2 As Short, dblVal As Double
+        '*** fill
+        sSearch = "fill:"
+        ' With no fill, the result is -1. FillPattern is left unchanged when no fill property is
+        ' present.
+        FillRGB = -1
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+                FillPattern = GetFillPatternId(s)
+
+                ' The colour is parsed only when the fill did not name a known pattern.
+                If FillPattern = 0 Then FillRGB = lColorByName(s)
+
+            End If
+        End If
+
+        '*** stroke
+        sSearch = "stroke:"
+        StrokeRGB = 0
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+
+                StrokeRGB = lColorByName(s)
+            End If
+        End If
+
+        '*** stroke-width
+        sSearch = "stroke-width:"
+        StrokeWidth = 0
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+
+
+                ' True only when s is a plain non-negative number, because Str puts a space before
+                ' it. "2" matches, while "2px", "-1" and "0.5" do not ("0.5" gives " .5"), so they
+                ' go through SVGValX.
+                If Str(Val(s)) = " " & s Then
+                    dblVal = Val(s)
+                    ' A zero width falls back to m_DefStrokeWidth.
+                    If dblVal <= 0 Then dblVal = m_DefStrokeWidth
+                    If fNoViewBox And m_InitUnit <> "px" Then
+                        ' Without a viewBox, and with a unit other than px, a unitless width is
+                        ' scaled by m_DefStrokeWidth.
+                        dblVal = dblVal * m_DefStrokeWidth
+                    End If
+
+                    StrokeWidth = dblVal
+                Else
+                    StrokeWidth = SVGValX(s)
+                End If
+            End If
+        End If
+
+        '*** font-size
+        sSearch = "font-size:"
+        FontSize = 0
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+                If fNoViewBox Then
+                    If m_InitUnit = "cm" Then
+                        If IsNumeric(s) Then
+                            ' A unitless size under a cm unit is converted to points, where
+                            ' 72/2.54 is points per centimetre. For example, 1 becomes about
+                            ' 18.43pt.
+                            s = Trim(Str(Val(s) * 0.65 * (72 / 2.54))) & "pt"
+                        End If
+                    End If
+                End If
+
+
+                If InStr(s, "pt") Then
+                    FontSize = pFontSize(SVGValY(s))
+                Else
+                    FontSize = SVGValY(s)
+                    ' Non-pt sizes are divided by 0.9, so 9 becomes 10.
+                    FontSize = FontSize / 0.9!
+                End If
+
+
+
+            End If
+        End If
+
+        '*** font-weight
+        sSearch = "font-weight:"
+        fBold = False
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+                If s = "bold" Then fBold = True
+                ' The changed flag is set for any font-weight, so "normal" reports a change to not
+                ' bold. Font-style works the same way.
+                fBoldChanged = True
+            End If
+        End If
+
+        '*** font-style
+        sSearch = "font-style:"
+        fItalic = False
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+
+                If s = "italic" Then fItalic = True
+                fItalicChanged = True
+            End If
+        End If
+
+        '*** font-family
+        sSearch = "font-family:"
+
+        i = InStr(sStyle, sSearch)
+
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+
+                ' TextFontNumber is only written when a font-family is present.
+                TextFontNumber = GetFontNumber(s)
+
+            End If
+        End If
+
+
+        '*** text-decoration
+
+        sSearch = "text-decoration:"
+        fUnderline = False
+        fStrikethrough = False
+        i = InStr(sStyle, sSearch)
+        If i Then
+            i2 = InStr(i, sStyle, ";")
+            If i2 Then
+                s = Mid(sStyle, i + Len(sSearch), i2 - i - Len(sSearch))
+                Replacement(s, Chr(34), vbNullString)
+                Replacement(s, "'", vbNullString)
+                s = Trim(s)
+                ' Only "underline" and "line-through" set their changed flags. Any other value
+                ' clears both flags without marking a change.
+                If s = "underline" Then
+                    fUnderline = True
+                    fUnderlineChanged = True
+
+                ElseIf s = "line-through" Then
+                    fStrikethrough = True
+                    fStrikethroughChanged = True
+                End If
+            End If
+        End If
+
+
+        GetStyle = True
+
+        Exit Function
+
+    End Function
+
+    Private Function GetLineStyle(ByRef sStrokeDashArray As String) As Integer
+        Dim sLineStyle() As String, sLine As String
+        Dim sToken() As String
+        Dim LineSvgNum As Short, i As Short
+        sLine = Replace(sStrokeDashArray, " ", Nothing)
+        sLine = CorrectSVGLineStyle(sLine)
+        Dim iLineStyle As Short
+
+        Dim Item As String
+        Dim Count As Short
+
+
+        iLineStyle = GetLineStyles(sLineStyle)
+
+
+        For i = 1 To iLineStyle
+            Item = sLineStyle(i)
+
+            ' A stored entry is "name, pattern". Only the pattern is compared, with signs and
+            ' spaces removed, so gap lengths stored as negatives still match.
+            Item = Mid(Item, InStr(Item, ",") + 1)
+            Item = Replace(Item, "-", Nothing)
+            Item = Replace(Item, " ", Nothing)
+
+
+            If Item = sLine Then
+                GetLineStyle = i
+                Exit Function
+
+            End If
+
+        Next
+        ' At 255 styles no new style is added, and the result is 0.
+        If iLineStyle = 255 Then Exit Function
+
+        For i = 1 To iLineStyle
+            Item = sLineStyle(i)
+
+            Item = Left(Item, InStr(Item, ",") - 1)
+            If Left(Item, 3) = "SVG" Then
+                ' Only the fourth character of an "SVG" name is read, so the number taken is a
+                ' single digit.
+                If Val(Mid(Item, 4, 1)) > LineSvgNum Then LineSvgNum = Val(Mid(Item, 4, 1))
+            End If
+        Next
+        sToken = Split(sLine, ",")
+        Count = ALen(sToken)
+        Dim flag As Boolean
+
+        flag = True
+
+        For i = 0 To Count - 1
+
+            ' Values are rounded to 2 decimals, and every second value (the gaps) gets a minus
+            ' sign. For example, "5,3" is stored as "5, -3".
+            sToken(i) = Trim(Str(Math.Round(Val(sToken(i)), 2)))
+
+            flag = Not flag
+
+            If flag Then
+
+
+                sToken(i) = "-" & sToken(i)
+
+            End If
+        Next
+
+        sLine = Nothing
+        For i = 0 To Count - 1
+            sLine = sLine & sToken(i) & ", "
+        Next
+        sLine = Left(sLine, Len(sLine) - 2)
+
+        LineSvgNum = LineSvgNum + 1
+        Item = "SVG" & (LineSvgNum) & ", " & sLine
+
+        iLineStyle = iLineStyle + 1
+        ReDim Preserve sLineStyle(iLineStyle)
+        sLineStyle(iLineStyle) = Item
+        ' Stores the extended table and returns the new style's 1-based index.
+        SetLineStyles(sLineStyle)
+        GetLineStyle = iLineStyle
+    End Function
+
+    Private Function CorrectSVGLineStyle(ByVal sLineStyle As String) As String
+        Dim sToken() As String
+        Dim i As Short
+        sToken = Split(sLineStyle, ",")
+
+
+        For i = 0 To UBound(sToken)
+            ' Only a token exactly equal to "0.03" is changed to "0". Tokens are joined again with
+            ' commas and no spaces.
+            If sToken(i) = "0.03" Then sToken(i) = "0"
+        Next
+
+        sLineStyle = Nothing
+
+        For i = 0 To UBound(sToken)
+            sLineStyle = sLineStyle & sToken(i) & ","
+        Next
+
+        CorrectSVGLineStyle = Left(sLineStyle, Len(sLineStyle) - 1)
+    End Function
+End Class

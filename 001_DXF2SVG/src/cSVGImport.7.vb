@@ -1,0 +1,906 @@
+Option Strict Off
+Option Explicit On
+Imports System.Xml
+
+Partial Friend Class cSVGImport
+
+	Private Function GetPoints(ByVal sPoints As String, ByRef xV() As Double, ByRef yV() As Double) As Integer
+		Dim vPoints() As String
+		Dim i As Integer
+		Dim j As Integer
+		Dim lPoints As Integer
+		Dim sPoint() As String
+		On Error GoTo ErrGetPoints
+		If Len(sPoints) = 0 Then GetPoints = 0 : Exit Function
+		vPoints = Nothing : sPoint = Nothing
+		Replacement(sPoints, vbCrLf, " ")
+		Replacement(sPoints, vbCr, " ")
+		Replacement(sPoints, vbLf, " ")
+		Replacement(sPoints, Chr(9), " ")
+		Replacement(sPoints, "  ", " ")
+		Replacement(sPoints, ", ", ",")
+		' Tokens are separated by spaces, and commas split x from y. Each whitespace form is
+		' turned into a space first, and ", " is collapsed, so "10, 20" stays one token. Tokens
+		' that do not split into exactly two parts are skipped.
+		i = GetToken(sPoints, vPoints, " ")
+		' The arrays are 1-based, and index 0 is unused. They are trimmed to the number of points
+		' actually read, which is also the return value. An empty string returns 0 and leaves the
+		' arrays untouched.
+		ReDim xV(i) : ReDim yV(i)
+		If i = 0 Then GetPoints = 0 : Exit Function
+		For j = 1 To i
+			If GetToken(vPoints(j), sPoint, ",") = 2 Then
+				lPoints = lPoints + 1
+				xV(lPoints) = SVGValX(sPoint(1))
+				yV(lPoints) = SVGValY(sPoint(2))
+				xV(lPoints) = ToAvaxX(xV(lPoints))
+				yV(lPoints) = ToAvaxY(yV(lPoints))
+			End If
+		Next j
+		ReDim Preserve xV(lPoints) : ReDim Preserve yV(lPoints)
+		GetPoints = lPoints
+		Exit Function
+' Any conversion error skips only the failing statement, so a bad coordinate does not abort the
+' remaining points.
+ErrGetPoints:
+		Resume Next
+	End Function
+
+	Private Function ImportLineToAvax(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal FillRGB As Integer, ByVal StrokeRGB As Integer, ByVal StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double) As Integer
+
+		Dim iEntityType As Short
+
+		Dim lIndex As Integer
+
+		Dim iFillType As Short
+		Dim iStrokeColor As Short
+		Dim iStrokeWidth As Short
+		Dim iLayer As Short
+
+		Dim FillPattern As AvaxFill_t
+		Dim OnlyVisible As Boolean
+		Dim iShowFlags As Integer
+		Dim lGroupCode_Renamed As Integer
+		Dim lInside As Integer
+		Dim lBackColor As Integer
+		Dim lForeColor As Integer
+		Dim lTypeFill As Integer
+		Dim lMaxVertices As Integer
+		Dim xShape(), yShape() As Double 'Vertices
+		Dim ShapeMat(,) As Double
+		Dim Closed As Boolean
+
+		FillPattern = Nothing
+
+		x1 = ToAvaxX(x1) : y1 = ToAvaxY(y1) : x2 = ToAvaxX(x2) : y2 = ToAvaxY(y2)
+		iLayer = m_iLayer
+		' With px units the SVG width is used directly as the line weight. Otherwise it is divided
+		' by the default stroke width, so 0.5 with a default of 0.25 gives weight 2. A zero
+		' default is replaced with 0.001 to avoid dividing by zero.
+		If m_InitUnit = "px" Then
+			iStrokeWidth = CShort(StrokeWidth)
+		Else
+			If m_DefStrokeWidth = 0 Then m_DefStrokeWidth = 0.001
+			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
+		End If
+		' Weights outside 1..255 fall back to 1.
+		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
+		' A stroke of -1 (none) is drawn in black.
+		If StrokeRGB = -1 Then StrokeRGB = 0
+		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
+		'Add the line
+		ImportLineToAvax = Add_Line(x1, y1, _elevation, x2, y2, _elevation, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
+		MainExplodeStr()
+	End Function
+
+	Private Function UboundDblX(ByRef a() As Double) As Integer
+		On Error GoTo GetBound
+		' UBound throws on an array that was never allocated, and this returns 0 for it instead.
+		UboundDblX = UBound(a)
+		Exit Function
+GetBound:
+		UboundDblX = 0
+	End Function
+
+	Private Function ImportPolylineToAvax(ByRef xp() As Double, ByRef yp() As Double, ByVal FillRGB As Integer, ByVal StrokeRGB As Integer, ByVal StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double) As Integer
+		Dim iEntityType As Short
+		Dim lIndex, b As Integer
+		Dim iFillType As Short
+		Dim iStrokeColor As Short
+		Dim iStrokeWidth As Short
+		Dim iLayer As Short
+		Dim v2(,) As Double
+		Dim FillPattern As AvaxFill_t
+		Dim OnlyVisible As Boolean
+		Dim iShowFlags As Integer
+		Dim lGroupCode_Renamed As Integer
+		Dim lInside As Integer
+		Dim lBackColor As Integer
+		Dim lForeColor As Integer
+		Dim lTypeFill As Integer
+		Dim lMaxVertices As Integer
+		Dim xShape() As Double
+		Dim yShape() As Double
+		Dim ShapeMat(,) As Double
+		Dim Closed As Boolean
+
+		ReDim xShape(UboundDblX(xp))
+		FillPattern = Nothing
+
+		iLayer = m_iLayer
+		If m_InitUnit = "px" Then
+			iStrokeWidth = CShort(StrokeWidth)
+		Else
+			If m_DefStrokeWidth = 0 Then m_DefStrokeWidth = 0.001
+			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
+		End If
+		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
+		If StrokeRGB = -1 Then StrokeRGB = 0
+		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
+		'Add the line
+		ImportPolylineToAvax = Add_PolyLine(xp, yp, xShape, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
+		MainExplodeStr()
+	End Function
+
+	Private Function ImportShapeToAvax(ByRef xp() As Double, ByRef yp() As Double, ByVal FillRGB As Integer, ByVal FillPattern As Integer, ByVal StrokeRGB As Integer, ByVal StrokeWidth As Double, ByVal iStyle As Short, ByVal OpacityPercentage As Double, ByRef mat2d(,) As Double) As Integer
+
+		Dim iEntityType As Short
+		Dim lIndex As Integer
+		Dim iFillType As Short
+		Dim iStrokeColor As Short
+		Dim iStrokeWidth As Short
+		Dim iLayer As Short
+		Dim iMaterial As Short
+		Dim FillPatt As AvaxFill_t
+		Dim OnlyVisible As Boolean
+		Dim iShowFlags As Integer
+		Dim lGroupCode_Renamed As Integer
+		Dim lInside As Integer
+		Dim lBackColor As Integer
+		Dim lForeColor As Integer
+		Dim lTypeFill As Integer
+		Dim lMaxVertices As Integer
+
+		Dim xShape() As Double 'Vertices
+		ReDim xShape(UboundDblX(xp)) 'save the vertices here
+		'Filling Flags
+		Dim shapeFill As Boolean 'fill color
+		If FillRGB = -1 Then
+			shapeFill = True
+		ElseIf OpacityPercentage <> 100 Then
+			FillPatt.iInForeColor = NearestPaletteIndexColor(FillRGB)
+		Else
+			FillPatt.iInForeColor = NearestPaletteIndexColor(FillRGB)
+		End If
+
+		Dim ShapeFlags As Integer
+
+		'added check for shape flag
+		Dim shapeOutline As Boolean 'StrokeColor
+		' The outline flag is set when there is no stroke or the opacity is not 100.
+		If StrokeRGB = -1 Or OpacityPercentage <> 100 Then shapeOutline = True
+
+		'added check for pattern flag
+		Dim patternPresent As Boolean
+		Dim patternScaled As Boolean
+		Dim FillPattNoScale As Boolean
+
+		FillPatt.lFlags = CreatePatternFlags(patternPresent, patternScaled, FillPattNoScale, shapeOutline, shapeFill)
+
+		iLayer = m_iLayer
+		If m_InitUnit = "px" Then
+			iStrokeWidth = CShort(StrokeWidth)
+		Else
+			If m_DefStrokeWidth = 0 Then m_DefStrokeWidth = 0.001
+			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
+		End If
+		' An equal stroke and fill colour selects fill type 0 (solid). Only then is the opacity
+		' encoded into the pattern string, so 50 gives "<OpacityPercent50>".
+		If StrokeRGB = FillRGB Then FillPatt.iType = 0
+		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
+		If StrokeRGB = -1 Then StrokeRGB = 0
+		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
+		' ExtractOff is True only while Add_Shape runs, and it is cleared before MainExplodeStr.
+		ExtractOff = True
+		If FillPatt.iType = 0 Then
+			If OpacityPercentage <> 100 Then 'Support for opacity percentage for solids
+				FillPatt.sPattern = "<OpacityPercent" & Trim(Str(OpacityPercentage)) & ">"
+			End If
+		End If
+		' A non-zero pattern number replaces any opacity string with the hatch from sPatterns and
+		' switches the type to 10. The number must be a valid index into sPatterns.
+		If FillPattern <> 0 Then
+			FillPatt.iType = 10
+			FillPatt.sPattern = sPatterns(FillPattern)
+		End If
+		ImportShapeToAvax = Add_Shape(xp, yp, xShape, FillPatt, sProp, iStrokeColor, iStrokeWidth, iStyle, iLayer, AvaxShapeType.Any_s, mat2d)
+		ExtractOff = False
+		MainExplodeStr()
+	End Function
+
+	Private Function ImportTextToAvax(ByVal sText As String, ByVal X As Double, ByVal Y As Double, ByVal sHeight As Double, ByVal sAngle As Double, ByVal FillRGB As Integer, ByVal StrokeRGB As Integer, ByVal StrokeWidth As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean, ByRef TextFontNumber As Short, ByRef lCharSet As Integer, ByRef mat2d(,) As Double) As Integer
+
+		Dim iStyle As Short
+		Dim lIndex As Integer
+		Dim iRotFlags As Short
+		Dim iFillType As Short
+		Dim iStrokeColor As Short
+		Dim iStrokeWidth As Short
+		Dim iLayer As Short
+		'Font variables
+		Dim fBold_B As Boolean
+		Dim fItalic_B As Boolean
+		Dim fUnderline_B As Boolean
+		Dim fStrikeOut_B As Boolean
+		Dim lSavedCharset As Integer
+		Dim iSavedFontNumber As Short
+		Dim FontNumber_B As Short
+		Dim lStyle As Short
+		Dim TextSizeH As Double
+		Dim TextSizeW As Double
+		Dim lHeight As Double
+		Dim ScaleH As Double
+		Dim TRANSFMat_Renamed(,) As Double
+		iStyle = 0
+		sText = RTrim(sText)
+		X = ToAvaxX(X) : Y = ToAvaxY(Y)
+		If TextFontNumber = 0 Then
+			FontNumber_B = m_iFontNumber
+		Else
+			FontNumber_B = TextFontNumber
+		End If
+		ScaleH = 0.3F
+		If ScaleH <= 0 Then ScaleH = 0.3
+		' Heights are divided by ScaleH (0.3), so a height of 3 becomes 10.
+		lHeight = sHeight / ScaleH
+		' lCharSet is ByRef, so the caller's charset is overwritten with -1.
+		lCharSet = -1
+		' A font number of 0 takes the class default, and anything outside 1..255 becomes font 1.
+		If FontNumber_B <= 0 Or FontNumber_B > 255 Then FontNumber_B = 1
+		Replacement(sText, vbCrLf, vbCr)
+		iLayer = m_iLayer
+		If m_InitUnit = "px" Then
+			iStrokeWidth = CShort(StrokeWidth)
+		Else
+			If m_DefStrokeWidth = 0 Then m_DefStrokeWidth = 0.001
+			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
+		End If
+		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
+		If FillRGB = -1 Then FillRGB = 0
+		' The fill colour, not the stroke colour, is used as the text colour. A fill of -1 means
+		' black.
+		iStrokeColor = NearestPaletteIndexColor(FillRGB) 'Strokecolor is used as text color
+		iRotFlags = 0
+		ReDim TRANSFMat_Renamed(3, 3)
+		oMath1.MATidn(TRANSFMat_Renamed)
+		If sAngle <> 0 Then
+			lStyle = 0
+			oMath1.Rot2dMat(sAngle, X, Y, lStyle, TRANSFMat_Renamed)
+			iRotFlags = 1
+		End If
+		If lHeight <= 0 Then lHeight = 1
+		TextSizeH = lHeight : TextSizeW = lHeight
+		If FontNumber_B = 0 Then FontNumber_B = 1
+		'Save the current font settings
+		iSavedFontNumber = FontNumber
+		fBold_B = FontBold
+		fItalic_B = FontItalic
+		fUnderline_B = FontUnderline
+		fStrikeOut_B = FontStrikethrough
+		lSavedCharset = FontCharset
+		FontBold = fBold
+		FontItalic = fItalic
+		FontUnderline = fUnderline
+		FontStrikethrough = fStrikeOut
+		FontCharset = lCharSet
+		FontNumber = FontNumber_B
+		'Add the text
+		ImportTextToAvax = Add_Text(sText, X, Y, _elevation, TextSizeH, TextSizeW, iRotFlags, TRANSFMat_Renamed, FontNumber_B, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
+		MainExplodeStr()
+		'Restore the font settings
+		FontBold = fBold_B
+		FontItalic = fItalic_B
+		FontUnderline = fUnderline_B
+		FontStrikethrough = fStrikeOut_B
+		FontCharset = lSavedCharset
+		FontNumber = iSavedFontNumber
+	End Function
+
+	Private Function ImportDocumentToAvax(ByVal xmlItem As XmlElement, ByVal x As Double, ByVal y As Double, ByVal sFontHeight As Double, ByVal sAngle As Double, ByVal FillRGB As Integer, ByVal StrokeWidth As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikethrough As Boolean, ByRef TextFontNumber As Short, ByVal preserveWhiteSpaces As Boolean, ByRef mat2d(,) As Double) As Integer
+		'Imports a (possibly formatted) text
+		Dim iRotFlags As Short
+		Dim iFillType As Short
+		Dim iStrokeColor As Short
+		Dim iStrokeWidth As Short
+		Dim iLayer As Short
+		Dim sTextH As String
+		Dim sTxtHeight As String
+		Dim TextWidth As Double
+		Dim TextSizeW As Double
+		Dim sFlags As Short
+		Dim FontNumber_C As Short
+		Dim lStrokeRGB As Integer
+		Dim lStyle As Short
+		Dim TextSizeH As Double
+		Dim AscentText As Double
+		Dim lHeight As Integer = 0
+		Dim ScaleH As Double
+		Dim AfterHeight As Double
+		Dim dAscent As Double
+		Dim dDeltaX As Double
+		Dim dDeltaY As Double
+		Dim sFinalDocumentItem As String
+		Dim sNoFormatText As String
+		Dim TRANSFMat_Renamed(,) As Double
+		Dim sDocument As String
+		Dim oItem As XmlElement
+		Dim lCount As Integer
+		Dim sFontFamilyList As String = ""
+		Dim spanX As Double
+		Dim spanY As Double
+		Dim firstspanx As Double
+		Dim firstspany As Double
+		Dim firstspanx1 As Boolean
+		Dim firstspany2 As Boolean
+		Dim firstspany3 As Double
+		Dim curBaselineY As Double
+		Dim bBoldShadow As Boolean
+		Dim bItalicShadow As Boolean
+		Dim bUnderlineShadow As Boolean
+		Dim bStrikethroughShadow As Boolean
+		Dim nSavedFillRGB As Integer
+		Dim bBoldSet As Boolean
+		Dim bItalicSet As Boolean
+		Dim bUnderlineSet As Boolean
+		Dim bStrikethroughSet As Boolean
+		Dim string2 As String
+		Dim TextName As String
+
+		ScaleH = 0.3F
+		If ScaleH <= 0 Then ScaleH = 0.3
+		TextWidth = m_ViewBoxWidth
+		iLayer = m_iLayer
+		If m_InitUnit = "px" Then
+			iStrokeWidth = CShort(StrokeWidth)
+		Else
+			If m_DefStrokeWidth = 0 Then m_DefStrokeWidth = 0.001
+			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
+		End If
+		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
+		If FillRGB = -1 Then FillRGB = 0
+		iStrokeColor = NearestPaletteIndexColor(FillRGB)
+		iRotFlags = 0
+		ReDim TRANSFMat_Renamed(3, 3)
+		oMath1.MATidn(TRANSFMat_Renamed)
+		If sAngle <> 0 Then
+			lStyle = 0
+			' The rotation pivot is x, y as passed in, because the conversion to drawing
+			' coordinates happens afterwards. Moving the conversion above this line would change
+			' the pivot.
+			oMath1.Rot2dMat(sAngle, x, y, lStyle, TRANSFMat_Renamed)
+			iRotFlags = 1
+		End If
+		If TextFontNumber <= 0 Or TextFontNumber > 255 Then TextFontNumber = 1 'Regular font
+		x = ToAvaxX(x) : y = ToAvaxY(y)
+		curBaselineY = y
+
+		'set initial flag values
+		bBoldShadow = fBold
+		bItalicShadow = fItalic
+		bUnderlineShadow = fUnderline
+		bStrikethroughShadow = fStrikethrough
+		nSavedFillRGB = FillRGB
+
+		sFinalDocumentItem = Nothing
+
+		'does this text have bold, italic or whatever?
+		If (fBold = True) Then sFinalDocumentItem = sFinalDocumentItem & "<b>"
+		If (fItalic = True) Then sFinalDocumentItem = sFinalDocumentItem & "<i>"
+		If (fUnderline = True) Then sFinalDocumentItem = sFinalDocumentItem & "<u>"
+		If (fStrikethrough = True) Then sFinalDocumentItem = sFinalDocumentItem & "<st>"
+
+		' scan the <tspan> elements of the current <text> element
+		' for the leftmost column and the lowest baseline
+		firstspanx = ToAvaxX(SVGValX(Str(x)))
+		firstspany = 0
+		firstspanx1 = True
+		firstspany2 = True
+
+		iFillType = NearestPaletteIndexColor(FillRGB)
+		sFinalDocumentItem = sFinalDocumentItem & "<c" & CStr(iStrokeColor) & ">"
+
+		' First pass, over tspans with non-empty text only. It finds the leftmost x, which the
+		' second pass uses as the origin for the "<x…>" offsets. firstspanx1 is always True here,
+		' so only the comparison decides.
+		For lCount = 0 To xmlItem.ChildNodes.Count - 1
+			If (xmlItem.ChildNodes(lCount).NodeType = XmlNodeType.Text) Then
+				'this is a text node attached to the <text>
+				Continue For
+			ElseIf (xmlItem.ChildNodes(lCount).NodeType = XmlNodeType.Element) Then
+				oItem = xmlItem.ChildNodes(lCount)
+				If (preserveWhiteSpaces = True) Then
+					sDocument = oItem.InnerText
+				Else
+					sDocument = oItem.InnerText.Trim()
+				End If
+				If (sDocument <> Nothing And UCase(oItem.Name) = "TSPAN") Then
+					If oItem.GetAttribute("x") <> Nothing Then
+						spanX = ToAvaxX(SVGValX(oItem.GetAttribute("x")))
+						'is this leftmost column?
+						If ((firstspanx >= spanX) Or (firstspanx1 = False)) Then
+							firstspanx1 = True
+							firstspanx = spanX
+						End If
+					End If
+					If oItem.GetAttribute("y") <> Nothing Then
+						spanY = -ToAvaxY(SVGValY(oItem.GetAttribute("y")))
+						'new line?
+						If ((firstspany > spanY) Or (firstspany2 = False)) Then
+							firstspany2 = True
+							firstspany = spanY
+						End If
+					End If
+				End If
+			End If
+		Next lCount
+
+		firstspany2 = False
+		For lCount = 0 To xmlItem.ChildNodes.Count - 1
+			sNoFormatText = Nothing
+			If (xmlItem.ChildNodes(lCount).NodeType = XmlNodeType.Text) Then
+				Continue For
+			ElseIf (xmlItem.ChildNodes(lCount).NodeType = XmlNodeType.Element) Then
+				oItem = xmlItem.ChildNodes(lCount)
+				If (preserveWhiteSpaces = True) Then
+					sDocument = oItem.InnerText
+				Else
+					sDocument = oItem.InnerText.Trim()
+				End If
+				' Literal angle brackets in the span text are doubled, which keeps them apart from
+				' the single-bracket format tags (<b>, <c3>, <dy…>) built around the text below.
+				Replacement(sDocument, "<", "<<")
+				Replacement(sDocument, ">", ">>")
+				If (sDocument <> Nothing And UCase(oItem.Name) = "TSPAN") Then
+					Replacement(sDocument, vbCrLf, vbCr)
+					string2 = oItem.GetAttribute("style")
+					' A tspan with no style attribute gets one built from its presentation
+					' attributes. For example, fill="red" font-size="12" becomes
+					' style="fill:red;font-size:12", with the last semicolon dropped, so that
+					' GetStyle can parse both forms the same way.
+					If (Len(string2) = 0) Then
+						' Directly extract all important attributes in <tspan>
+						sTxtHeight = oItem.GetAttribute("fill")
+						If (sTxtHeight = Nothing) = False Then
+							string2 &= "fill:" & sTxtHeight & ";"
+						End If
+						sTxtHeight = oItem.GetAttribute("font-size")
+						If (sTxtHeight = Nothing) = False Then
+							string2 &= "font-size:" & sTxtHeight & ";"
+						End If
+						sTxtHeight = oItem.GetAttribute("font-weight")
+						If (sTxtHeight = Nothing) = False Then
+							string2 &= "font-weight:" & sTxtHeight & ";"
+						End If
+						sTxtHeight = oItem.GetAttribute("font-style")
+						If (sTxtHeight = Nothing) = False Then
+							string2 &= "font-style:" & sTxtHeight & ";"
+						End If
+						sTxtHeight = oItem.GetAttribute("font-family")
+						If (sTxtHeight = Nothing) = False Then
+							' A font-family taken from an attribute stays in sFontFamilyList for
+							' the following spans that name none.
+							sFontFamilyList = sTxtHeight
+							string2 &= "font-family:" & sTxtHeight & ";"
+						End If
+						sTxtHeight = oItem.GetAttribute("text-decoration")
+						If (sTxtHeight = Nothing) = False Then
+							string2 &= "text-decoration:" & sTxtHeight & ";"
+						End If
+
+						If string2 <> Nothing Then
+							string2 = "style=""" & Left(string2, Len(string2) - 1) & """"
+						End If
+					End If
+					TextName = oItem.GetAttribute("baseline-shift")
+					If (Len(string2) <> 0) Then
+						' GetStyle overwrites FillRGB and the ByRef style flags for each span. The
+						' flags are put back from the shadow copies at the end, so the caller gets
+						' its values back unchanged.
+						GetStyle(string2, FillRGB, lStrokeRGB, 0, 0, AfterHeight, fBold, fItalic, fUnderline, fStrikethrough, FontNumber_C, bBoldSet, bItalicSet, bUnderlineSet, bStrikethroughSet, True)
+						GetFontName(FontNumber_C, sFontFamilyList, 0)
+					End If
+					dDeltaX = SVGValX(oItem.GetAttribute("dx"))
+					' A non-zero dx takes precedence, and then any x on the span is ignored. An x
+					' offset is relative to the leftmost span column, so 12 against a leftmost 10
+					' gives "<x2>". It is never negative, because firstspanx is the minimum.
+					If dDeltaX = 0 Then
+						If oItem.GetAttribute("x") <> Nothing Then
+							spanX = ToAvaxX(SVGValX(oItem.GetAttribute("x")))
+							sFinalDocumentItem = sFinalDocumentItem & "<x" & Trim(Str(spanX - firstspanx)) & ">"
+						End If
+					Else
+						sFinalDocumentItem = sFinalDocumentItem & "<dx" & Trim(Str(dDeltaX)) & ">"
+					End If
+					If (AscentText = 0) Then
+						AscentText = TextAscent(sFontFamilyList, AfterHeight, fBold, fItalic, fUnderline, fStrikethrough) / 0.3
+					Else
+						AscentText = 0
+					End If
+					dDeltaY = SVGValY(oItem.GetAttribute("dy"))
+					If dDeltaY = 0 Then
+						If oItem.GetAttribute("y") <> Nothing Then
+							spanY = ToAvaxY(SVGValY(oItem.GetAttribute("y")))
+							dAscent = TextAscent(sFontFamilyList, AfterHeight, fBold, fItalic, fUnderline, fStrikethrough)
+							If (firstspany2 = False) Then
+								firstspany3 = dAscent
+								firstspany2 = True
+							End If
+							' With no dy, the shift is the distance from the current baseline to
+							' the span's y, less the font ascent. For example, baseline 100, span
+							' y 80 and ascent 5 give dy 15 and a new baseline of 85. The tag is
+							' always emitted, even when the shift is 0.
+							dDeltaY = curBaselineY - spanY - dAscent
+							curBaselineY = spanY + dAscent
+						End If
+					End If
+					sFinalDocumentItem = sFinalDocumentItem & "<dy" & Trim(Str(dDeltaY)) & ">"
+
+					'Apply text properties
+					If (Len(string2) <> 0) Then
+						'color change?
+						If (FillRGB > -1) Then
+							' sNoFormatText collects the tags that undo this span's formatting,
+							' and it is appended after the span text. For example, a bold span
+							' inside non-bold text becomes "<b>text</b>", so the next span starts
+							' from the base format again. The colour is reset to the base fill
+							' index iFillType.
+							sNoFormatText = sNoFormatText & "<c" & CStr(iFillType) & ">"
+							iStrokeColor = NearestPaletteIndexColor(FillRGB)
+							sFinalDocumentItem = sFinalDocumentItem & "<c" & CStr(iStrokeColor) & ">"
+						End If
+						If bBoldSet Then
+							If (bBoldShadow = True And fBold = False) Then
+								sFinalDocumentItem = sFinalDocumentItem & "</b>"
+								sNoFormatText = sNoFormatText & "<b>"
+							ElseIf (bBoldShadow = False And fBold = True) Then
+								sFinalDocumentItem = sFinalDocumentItem & "<b>"
+								sNoFormatText = sNoFormatText & "</b>"
+							End If
+						End If
+						If bItalicSet Then
+							If (bItalicShadow = True And fItalic = False) Then
+								sFinalDocumentItem = sFinalDocumentItem & "</i>"
+								sNoFormatText = sNoFormatText & "<i>"
+							ElseIf (bItalicShadow = False And fItalic = True) Then
+								sFinalDocumentItem = sFinalDocumentItem & "<i>"
+								sNoFormatText = sNoFormatText & "</i>"
+							End If
+						End If
+						If bUnderlineSet Then
+							If (bUnderlineShadow = True And fUnderline = False) Then
+								sFinalDocumentItem = sFinalDocumentItem & "</u>"
+								sNoFormatText = sNoFormatText & "<u>"
+							ElseIf (bUnderlineShadow = False And fUnderline = True) Then
+								sFinalDocumentItem = sFinalDocumentItem & "<u>"
+								sNoFormatText = sNoFormatText & "</u>"
+							End If
+						End If
+						If bStrikethroughSet Then
+							If (bStrikethroughShadow = True And fStrikethrough = False) Then
+								sFinalDocumentItem = sFinalDocumentItem & "</st>"
+								sNoFormatText = sNoFormatText & "<st>"
+							ElseIf (bStrikethroughShadow = False And fStrikethrough = True) Then
+								sFinalDocumentItem = sFinalDocumentItem & "<st>"
+								sNoFormatText = sNoFormatText & "</st>"
+							End If
+						End If
+						' An out-of-range font number falls back to the base font, so no "<f…>"
+						' tag is written for it.
+						If (FontNumber_C <= 0 Or FontNumber_C > 255) Then FontNumber_C = TextFontNumber
+
+						'font change?
+						If (FontNumber_C <> TextFontNumber) Then
+							' change to new font for just this item
+							sFinalDocumentItem = sFinalDocumentItem & "<f" & CStr(FontNumber_C) & ">"
+							' change back to original font
+							sNoFormatText = sNoFormatText & "<f" & CStr(TextFontNumber) & ">"
+						End If
+						If (AfterHeight > 0) Then
+							If (sFontHeight <> AfterHeight) Then
+								' The first span whose size differs sets TextSizeH to its ratio to
+								' the base height and is written as "<s1>". Later sizes are
+								' written relative to that ratio. With base 10 and a first span of
+								' 20, the ratio is 2, and a later span of 30 gives "<s15>". The
+								' final font height below is this ratio divided by ScaleH.
+								If (TextSizeH = 0) Then
+									TextSizeH = AfterHeight / sFontHeight
+									sTextH = "1"
+								Else
+									sTextH = Trim(Str(AfterHeight / TextSizeH))
+								End If
+								sFinalDocumentItem = sFinalDocumentItem & "<s" & sTextH & ">"
+								sNoFormatText = sNoFormatText & "<s1>"
+							End If
+						End If
+					End If
+					'is it a super or sub part of the text?
+					If (TextName <> Nothing) Then
+						' Only "super" and "sub" are honoured. Both are undone after the span with
+						' "<baseline>", and any other baseline-shift value is ignored.
+						Select Case LCase(TextName)
+							Case "super"
+								sFinalDocumentItem = sFinalDocumentItem & "<super>"
+								sNoFormatText = sNoFormatText & "<baseline>"
+							Case "sub"
+								sFinalDocumentItem = sFinalDocumentItem & "<sub>"
+								sNoFormatText = sNoFormatText & "<baseline>"
+						End Select
+					End If
+					sFinalDocumentItem = sFinalDocumentItem & sDocument & sNoFormatText
+				End If
+			End If
+		Next lCount
+		sFlags = 0
+		If (TextSizeH <> 0) Then
+			sFontHeight = TextSizeH / ScaleH
+		Else
+			sFontHeight = sFontHeight / ScaleH
+		End If
+		If iRotFlags = 1 Then
+			' The angle is recovered from the matrix only when a rotation was built; otherwise it
+			' is 0.
+			sAngle = oMath1.GetTransformationAngle(TRANSFMat_Renamed)
+		Else
+			sAngle = 0
+		End If
+		TextSizeW = 0
+		ImportDocumentToAvax = Add_ShapeDocument(sFinalDocumentItem, x, y, _elevation, TextSizeW, sFontHeight, sAngle, sProp, TextFontNumber, iFillType, iStrokeWidth, sFlags, iLayer, lHeight, mat2d)
+		MainExplodeStr()
+
+		'restore saved flag values
+		fBold = bBoldShadow
+		fItalic = bItalicShadow
+		fUnderline = bUnderlineShadow
+		fStrikethrough = bStrikethroughShadow
+		FillRGB = nSavedFillRGB
+
+	End Function
+
+	Private Function TextAscent(ByRef sFontName As String, ByRef TextScale As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean) As Double
+		Dim Min1x As Double
+		Dim Min1y As Double
+		Dim Max1x As Double
+		Dim Max1y As Double
+		Dim Min0x As Double
+		Dim Min0y As Double
+		Dim Max0x As Double
+		Dim Max0y As Double
+		Dim sTextAscent As String
+
+		'The string to detect top height of letters is "f"
+		sTextAscent = "f"
+		GetTextBorder(sTextAscent, Min0x, Min1y, Max0x, Max1y, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+		'The string to detect the font's baseline is "$"
+		sTextAscent = "$"
+		GetTextBorder(sTextAscent, Min0x, Min0y, Max0x, Max0y, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+		' The ascent is the top of the "$" box minus the bottom of the "f" box.
+		TextAscent = Max0y - Min1y
+	End Function
+
+	Private Function TextMaxHeight(ByRef sFontName As String, ByRef TextScale As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean) As Double
+		Dim sTextHeight As String
+		sTextHeight = "@$"
+		' The height of "@$" is scaled by 1.17.
+		TextMaxHeight = 1.17 * TextHeight(sTextHeight, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+	End Function
+
+	Private Function TextHeight(ByRef sText As String, ByRef sFontName As String, ByRef TextScale As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean) As Double
+		'Returns the height of a string of text
+		Dim Width As Double
+		Dim Height As Double
+
+		TextSize(sText, Width, Height, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+		TextHeight = Height
+	End Function
+
+	Private Sub TextSize(ByVal sText As String, ByRef Width As Double, ByRef Height As Double, ByRef sFontName As String, ByRef TextScale As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean)
+		'Calculates the width and height of a given text in a given font
+		Dim Maxx As Double
+		Dim Minx As Double
+		Dim Maxy As Double
+		Dim Miny As Double
+		Dim Maxxt As Double
+		Dim Minxt As Double
+		Dim Maxyt As Double
+		Dim Minyt As Double
+		Dim ExtensionLength As Double
+		Dim ExtensionStart As Double
+		Dim ExtensionEnd As Double
+		Dim BlankCharsNumber As Short
+
+		GetTextBorder(sText, Minx, Miny, Maxx, Maxy, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+		Width = Maxx - Minx
+		Height = Maxy - Miny
+		' Leading or trailing blanks add the width of one blank each, taken as the width of "a a"
+		' less two widths of "a". For example, 3 - 2×1 gives 1 per blank. Text without such blanks
+		' gets 1.5 widths of "." added instead.
+		If Len(sText) > Len(Trim(sText)) Then
+			GetTextBorder("a a", Minxt, Maxyt, Maxxt, Minyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+
+			GetTextBorder("a", ExtensionStart, Maxyt, ExtensionEnd, Minyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+			ExtensionLength = Maxxt - Minxt - 2 * (ExtensionEnd - ExtensionStart)
+			BlankCharsNumber = CShort(Len(sText) - Len(Trim(sText)))
+			Width = Width + BlankCharsNumber * ExtensionLength
+		Else
+
+			GetTextBorder(".", Minxt, Maxyt, Maxxt, Minyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+			Width = Width + 1.5 * (Maxxt - Minxt)
+		End If
+	End Sub
+
+	Private Sub GetTextBorder(ByVal sText As String, ByRef Minx As Double, ByRef Miny As Double, ByRef Maxx As Double, ByRef Maxy As Double, ByRef sFontName As String, ByRef TextScale As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean)
+		Dim xl1() As Double
+		Dim yl1() As Double
+		Dim xl2() As Double
+		Dim yl2() As Double
+		GetTextVectors(sText, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut, xl1, yl1, xl2, yl2)
+		GetLinesBorder(xl1, yl1, xl2, yl2, Minx, Miny, Maxx, Maxy)
+	End Sub
+
+	Private Sub GetLinesBorder(ByRef x1() As Double, ByRef y1() As Double, ByRef x2() As Double, ByRef y2() As Double, ByRef Minx As Double, ByRef Miny As Double, ByRef Maxx As Double, ByRef Maxy As Double)
+		Dim Min1x As Double
+		Dim Min1y As Double
+		Dim Max1x As Double
+		Dim Max1y As Double
+		Dim Min2x As Double
+		Dim Min2y As Double
+		Dim Max2x As Double
+		Dim Max2y As Double
+		oMath1.VerticesBorder(x1, y1, Min1x, Min1y, Max1x, Max1y)
+		oMath1.VerticesBorder(x2, y2, Min2x, Min2y, Max2x, Max2y)
+
+		' The result is the union of the two bounding boxes.
+		If Min1x < Min2x Then Minx = Min1x Else Minx = Min2x
+		If Max1x > Max2x Then Maxx = Max1x Else Maxx = Max2x
+		If Min1y < Min2y Then Miny = Min1y Else Miny = Min2y
+		If Max1y > Max2y Then Maxy = Max1y Else Maxy = Max2y
+	End Sub
+
+	Private Function GetTextVectors(ByRef sText As String, ByRef sFontName As String, ByRef TextScale As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean, ByRef x1() As Double, ByRef y1() As Double, ByRef x2() As Double, ByRef y2() As Double) As Integer
+		Dim Txtscale2 As Double
+		' Empty text or a non-positive scale returns 0 and leaves the arrays unallocated.
+		If Len(sText) = 0 Or TextScale <= 0 Then Exit Function
+
+		Txtscale2 = TextScale * 0.6 'Convert the text to be 0.6 of the original
+
+		If Txtscale2 <= 0 Then Exit Function
+		GetTextVectors = GetTextVectorsAPI(sText, sFontName, Txtscale2, fBold, fItalic, fUnderline, fStrikeOut, x1, y1, x2, y2, avIndex)
+	End Function
+
+	Public Function GetTextVectorsAPI(ByVal sText As String, ByVal sFontName As String, ByRef TxtHeight As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikethrough As Boolean, ByRef x1() As Double, ByRef y1() As Double, ByRef x2() As Double, ByRef y2() As Double, ByRef mIndex As Integer) As Integer
+		'pass a string of text to the function along with a font type
+		'pass back 2 floating point arrays
+		Dim a1 As Integer
+		Dim a2 As Integer
+		Dim Hi() As Integer
+		Dim atotphrase As Integer
+		Dim ilalength As Integer
+		Dim iCount As Integer
+		Dim TextScale As Double
+		Dim iSlant As Integer
+		Dim iUline As Integer
+		Dim ilnthru As Integer
+		Dim iOutline As Integer
+		Dim lFNum As Integer
+		Dim sStyle As Integer
+		Dim i As Integer
+
+		' check for a carriage return at the end of the text
+		If (Right(sText, 1) = vbCr) Then
+			sText = Mid(sText, 1, Len(sText) - 1)
+		End If
+		' check if the font is blank
+		If sFontName = Nothing Then
+			sFontName = FontName
+		End If
+		TextScale = 1.04
+		If fItalic Then iSlant = 1 Else iSlant = 0
+		If fUnderline Then iUline = 1 Else iUline = 0
+		If fStrikethrough Then ilnthru = 1 Else ilnthru = 0
+		sStyle = 1
+		If (sStyle < 0 Or sStyle > 2) Then sStyle = 1
+		iOutline = 0
+		If (fBold = True) Then
+			lFNum = 800
+		Else
+			lFNum = 600
+		End If
+		' Heights and coordinates use a fixed-point scale of 10000, and the loop below divides by
+		' the same factor.
+		ilalength = CInt(TxtHeight * 10000)
+		If atotphrase = 0 Then
+			atotphrase = 4
+			ReDim Hi(atotphrase)
+			Hi(1) = a1
+			Hi(2) = a2
+			Hi(3) = a1
+			Hi(4) = a2
+		End If
+		If (atotphrase <> 0) Then
+			ReDim Hi(atotphrase * 4 - 1)
+		End If
+
+		ReDim x1(atotphrase)
+		ReDim y1(atotphrase)
+		ReDim x2(atotphrase)
+		ReDim y2(atotphrase)
+		iCount = 0
+		' Each segment takes four consecutive entries of Hi, i-1 to i+2. For four segments that
+		' covers indices 0..15, matching the ReDim above. The output arrays are 1-based.
+		For i = 1 To atotphrase * 4 Step 4
+			iCount = iCount + 1
+			x1(iCount) = CSng(Hi(i - 1)) / 10000.0
+			y1(iCount) = CSng(Hi(i)) / 10000.0
+			x2(iCount) = CSng(Hi(i + 1)) / 10000.0
+			y2(iCount) = CSng(Hi(i + 2)) / 10000.0
+		Next
+		GetTextVectorsAPI = atotphrase
+	End Function
+
+	Private Function ImportCircleToAvax(ByVal x1 As Double, ByVal y1 As Double, ByVal r1 As Double, ByVal FillRGB As Integer, ByVal StrokeRGB As Integer, ByVal StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double) As Integer
+		Dim iEntityType As Short
+		Dim lIndex As Integer
+		Dim iFillType As Short
+		Dim iStrokeColor As Short
+		Dim iStrokeWidth As Short
+		Dim iLayer As Short
+		Dim iMaterial As Short
+		Dim xShape() As Double
+		Dim yShape() As Double
+		Dim ShapeMat() As Double
+		Dim FillPattern As Integer
+		Dim FillPatt As AvaxFill_t
+		Dim NumArcSegments As Integer
+		Dim OpacityPercent As Double
+
+		NumArcSegments = c_CircleSectors
+		x1 = ToAvaxX(x1) : y1 = ToAvaxY(y1)
+		iLayer = m_iLayer
+		If m_InitUnit = "px" Then
+			iStrokeWidth = CShort(StrokeWidth)
+		Else
+			If m_DefStrokeWidth = 0 Then m_DefStrokeWidth = 0.001
+			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
+		End If
+		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
+		If StrokeRGB = -1 Then StrokeRGB = 0
+		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
+		FillPatt = Nothing
+		OpacityPercent = 100
+		' A filled circle is imported as a polygon through ImportShapeToAvax, and an unfilled one
+		' as a true circle. The centre is already converted here, and ImportShapeToAvax does not
+		' convert again.
+		If FillRGB <> -1 Then
+			Dim ArcSegmentsLength2 As Double
+			' The segment count is the circumference divided by ArcSegmentsLength, so r 10 with
+			' length 2 gives 31 segments. The result is clamped to the min and max sector counts.
+			' When ArcSegmentsLength is 0, the fixed 72 is used.
+			If ArcSegmentsLength <> 0 Then
+				ArcSegmentsLength2 = 6.28385308 * r1
+				NumArcSegments = CInt(Int(ArcSegmentsLength2 / ArcSegmentsLength))
+				If NumArcSegments < c_MinCircleSectors Then NumArcSegments = c_MinCircleSectors
+				If NumArcSegments > c_MaxCircleSectors Then NumArcSegments = c_MaxCircleSectors
+			End If
+			If oMath1.GetCircleVertices(x1, y1, r1, NumArcSegments, xShape, yShape, ShapeMat) Then
+				' StrokeRGB has already been mapped from -1 to 0 above, so the shape import
+				' receives black rather than "no stroke".
+				ImportCircleToAvax = ImportShapeToAvax(xShape, yShape, FillRGB, FillPattern, StrokeRGB, StrokeWidth, iStyle, OpacityPercent, mat2d)
+			End If
+		Else 'not filled
+			Dim lForced As Boolean
+			lForced = False
+			ImportCircleToAvax = Add_Circle(x1, y1, _elevation, r1, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
+		End If
+		MainExplodeStr()
+	End Function
+End Class
