@@ -6,6 +6,7 @@ Module LibGen
     Public D_DemoMSG As String
     Public m_UserName As String
     Public BlackColorIndex As Integer
+    Public oGlobals As cGlobals
     Public WhiteColorIndex As Integer
 
     ''' <summary>

@@ -115,7 +115,7 @@ Imports System.Runtime.InteropServices
     End Sub
 
     Private Sub InsertDemo()
-        If fDemoMode Then
+        If LibGen.fDemoMode Then
             Dim l As cLine, t As cText
             Dim d As Double
             l = New cLine
