@@ -26,6 +26,14 @@ Imports System.Runtime.InteropServices
         End If
     End Function
     '
+    ' ABOUT
+    '
+    Public Sub About()
+        Using f As New frmAbout
+            f.ShowDialog()
+        End Using
+    End Sub
+    '
     ' LAYERS
     '
     Public Function SetLayers(ByRef LayerNames() As String, ByRef LayerFlags() As Short, ByRef LayerColorIndex() As Short, ByRef LayerLineTypeName() As String) As Boolean
@@ -260,8 +268,7 @@ Imports System.Runtime.InteropServices
         For i = 1 To UBound(m_Blocks)
             m_Blocks(i) = Nothing
         Next
-
-        oGlobals = Nothing
+        ' oGlobals is shared with the newest cDXF, so a finalizer must not clear it.
     End Sub
     Protected Overrides Sub Finalize()
         Class_Terminate()

@@ -53,7 +53,6 @@ Friend Class frmAbout
 	''' </summary>
 	Private Sub frmAbout_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
 		Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-		Timer1.Interval = 0
 		Timer1.Enabled = False
 		Me.Close()
 		eventArgs.KeyChar = Chr(KeyAscii)
@@ -80,14 +79,15 @@ Friend Class frmAbout
 	End Sub
 	
 	Private Sub frmAbout_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-		Timer1.Interval = 0
 		Timer1.Enabled = False
 	End Sub
 	
 	Private Sub Label3_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Label3.Click
+		Process.Start("mailto:" & Label3.Text)
 	End Sub
 	
 	Private Sub Label5_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Label5.Click
+		Process.Start(ReselerURL)
 	End Sub
 	
 	Private Sub Picture1_Click()
@@ -97,7 +97,6 @@ Friend Class frmAbout
 	''' Works once: the timer disables itself before closing the window.
 	''' </summary>
 	Private Sub Timer1_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer1.Tick
-		Timer1.Interval = 0
 		Timer1.Enabled = False
 		Me.Close()
 	End Sub
