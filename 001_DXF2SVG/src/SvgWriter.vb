@@ -572,11 +572,11 @@ ErrOpenSVG:
     End Function
 
     ''' <summary>
-    ''' sUnicodeText: StrToHex consumes its ByRef argument. AddText passes its own ByVal copy, so
-    ''' the caller's text is untouched.
+    ''' sUnicodeText: Writes each character as an XML numeric character reference. Example: "A&amp;"
+    ''' gives "&amp;#x41;&amp;#x26;".
     ''' </summary>
     Private Function sUnicodeText(ByRef sText As String) As String
-        sUnicodeText = StrToHex(sText)
+        sUnicodeText = String.Concat(sText.Select(Function(c) "&#x" & Hex(AscW(c)) & ";"))
     End Function
 
 

@@ -301,10 +301,9 @@ Public Class cDXF2SVG
                         y = Elem(i).Vert(2).y
                     End If
                     ' The steps are composed in this order: rotation about the block base point,
-                    ' then scale about it, then the move to the transformed insertion point, and
-                    ' finally the combination with the current matrix. Changing the order changes
-                    ' where the block contents land.
-                    oMath.Transform2xy(x, y, mMat2D)
+                    ' then scale about it, then the move from the base point to the insertion
+                    ' point, and finally the combination with the current matrix. Changing the
+                    ' order changes where the block contents land.
                     ix = 0
                     ' va applicato alla trasf corrente
                     oldmatrix = VB6.CopyArray(mMat2D)
@@ -341,9 +340,9 @@ Public Class cDXF2SVG
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
                     End If
-                    If xlin <> 0 Or ylin <> 0 Then
+                    If xlin <> oldx Or ylin <> oldy Then
                         ReDim mRot2d(3, 3)
-                        oMath.Move2dMat(xlin, ylin, ix, mRot2d)
+                        oMath.Move2dMat(xlin - oldx, ylin - oldy, ix, mRot2d)
                         oMath.MATmul(mMoveTMP, mRot2d, ix)
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
@@ -540,7 +539,6 @@ nextElem:
                         x = Elem(i).Vert(2).x
                         y = Elem(i).Vert(2).y
                     End If
-                    oMath.Transform2xy(x, y, mMat2D)
                     ix = 0
                     oldmatrix = VB6.CopyArray(mMat2D)
                     xlin = x
@@ -575,9 +573,9 @@ nextElem:
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
                     End If
-                    If xlin <> 0 Or ylin <> 0 Then
+                    If xlin <> oldx Or ylin <> oldy Then
                         ReDim mRot2d(3, 3)
-                        oMath.Move2dMat(xlin, ylin, ix, mRot2d)
+                        oMath.Move2dMat(xlin - oldx, ylin - oldy, ix, mRot2d)
                         oMath.MATmul(mMoveTMP, mRot2d, ix)
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
@@ -727,9 +725,9 @@ L0:
             Case 1
                 AcadRGBColor = 255
             Case 2
-                AcadRGBColor = -1
+                AcadRGBColor = 65535
             Case 3
-                AcadRGBColor = -256
+                AcadRGBColor = 65280
             Case 4
                 AcadRGBColor = 16776960
             Case 5
@@ -803,11 +801,11 @@ L0:
             Case 39
                 AcadRGBColor = 3490383
             Case 40
-                AcadRGBColor = -16385
+                AcadRGBColor = 49151
             Case 41
                 AcadRGBColor = 11201279
             Case 42
-                AcadRGBColor = -29251
+                AcadRGBColor = 36285
             Case 43
                 AcadRGBColor = 8302013
             Case 44
@@ -823,15 +821,15 @@ L0:
             Case 49
                 AcadRGBColor = 3492175
             Case 50
-                AcadRGBColor = -1
+                AcadRGBColor = 65535
             Case 51
                 AcadRGBColor = 11206655
             Case 52
-                AcadRGBColor = -16963
+                AcadRGBColor = 48573
             Case 53
                 AcadRGBColor = 8306109
             Case 54
-                AcadRGBColor = -32383
+                AcadRGBColor = 33153
             Case 55
                 AcadRGBColor = 5669249
             Case 56
@@ -843,15 +841,15 @@ L0:
             Case 59
                 AcadRGBColor = 3493711
             Case 60
-                AcadRGBColor = -65
+                AcadRGBColor = 65471
             Case 61
                 AcadRGBColor = 11206634
             Case 62
-                AcadRGBColor = -17011
+                AcadRGBColor = 48525
             Case 63
                 AcadRGBColor = 8306093
             Case 64
-                AcadRGBColor = -32416
+                AcadRGBColor = 33120
             Case 65
                 AcadRGBColor = 5669238
             Case 66
@@ -863,15 +861,15 @@ L0:
             Case 69
                 AcadRGBColor = 3493705
             Case 70
-                AcadRGBColor = -129
+                AcadRGBColor = 65407
             Case 71
                 AcadRGBColor = 11206612
             Case 72
-                AcadRGBColor = -17058
+                AcadRGBColor = 48478
             Case 73
                 AcadRGBColor = 8306077
             Case 74
-                AcadRGBColor = -32448
+                AcadRGBColor = 33088
             Case 75
                 AcadRGBColor = 5669227
             Case 76
@@ -883,15 +881,15 @@ L0:
             Case 79
                 AcadRGBColor = 3493698
             Case 80
-                AcadRGBColor = -193
+                AcadRGBColor = 65343
             Case 81
                 AcadRGBColor = 11206591
             Case 82
-                AcadRGBColor = -17106
+                AcadRGBColor = 48430
             Case 83
                 AcadRGBColor = 8306061
             Case 84
-                AcadRGBColor = -32481
+                AcadRGBColor = 33055
             Case 85
                 AcadRGBColor = 5669216
             Case 86
@@ -903,15 +901,15 @@ L0:
             Case 89
                 AcadRGBColor = 3493691
             Case 90
-                AcadRGBColor = -256
+                AcadRGBColor = 65280
             Case 91
                 AcadRGBColor = 11206570
             Case 92
-                AcadRGBColor = -17152
+                AcadRGBColor = 48384
             Case 93
                 AcadRGBColor = 8306046
             Case 94
-                AcadRGBColor = -32512
+                AcadRGBColor = 33024
             Case 95
                 AcadRGBColor = 5669206
             Case 96
@@ -1299,10 +1297,11 @@ L0:
         ' With Resume Next, any runtime error skips only the failing statement and reading
         ' continues.
         On Error GoTo L0
-        Erase memDXF
+        Erase memDXF, memBLK, Blocks, Layers
 
 
         DXFCount = 0
+        BLKCount = 0 : nBlocks = 0 : nLayers = 0 : fLim = False
         InsertPath.Clear()
         ' apre il  file
         FI = FreeFile()
@@ -1382,9 +1381,9 @@ L0:
                     Tipo = 2
                 ElseIf sVal = "POLYLINE" Then
                     ' This loop reads the POLYLINE header straight through to the first VERTEX. It
-                    ' keeps only widths (40, 41) and flags (70) and drops every other code in
-                    ' between. GoTo nextline then skips the write test for that VERTEX, so each
-                    ' vertex's 10/20 pair is added to Ptmp until SEQEND writes the whole polyline.
+                    ' keeps widths (40, 41), flags (70), colour (62) and layer (8) and drops every
+                    ' other code in between. GoTo nextline then skips the write test for that VERTEX,
+                    ' so each vertex's 10/20 pair is added to Ptmp until SEQEND writes the polyline.
                     Do
                         Call Readkey(FI, cod, sVal)
                         If sVal = "EOF" Then
@@ -1395,6 +1394,10 @@ L0:
                             pStartW = Val(sVal)
                         ElseIf cod = 41 Then
                             pEndW = Val(sVal)
+                        ElseIf cod = 62 Then
+                            Col = Val(sVal)
+                        ElseIf cod = 8 Then
+                            Layer = sVal
                         End If
                         ' Bit 1 of this flag marks a closed polyline; WriteElements then repeats
                         ' the first point at the end.
@@ -1407,21 +1410,6 @@ L0:
                     v0 = -1
                     GoTo nextline
                 ElseIf sVal = "SPLINE" Then
-                    Do
-                        Call Readkey(FI, cod, sVal)
-                        If sVal = "EOF" Then
-                            Exit Do
-                        End If
-                        If cod = 40 Then
-                            ' larghezza iniziale
-                            pStartW = Val(sVal)
-                        ElseIf cod = 41 Then
-                            pEndW = Val(sVal)
-                        End If
-                        If cod = 70 Then
-                            v1 = Val(sVal)
-                        End If
-                    Loop Until sVal = "VERTEX"
                     Tipo = 3
                     v0 = -1
                     GoTo nextline
@@ -1509,8 +1497,8 @@ L0:
 
             ElseIf cod = 62 Then
                 Col = Val(sVal)
-            ElseIf cod = 66 Then
-                ' vertex follows flag
+            ElseIf cod = 66 And Tipo = 3 Then
+                ' vertex follows flag (POLYLINE only)
                 fClosed = (Val(sVal) = 1)
                 If fClosed Then
                     v0 = -1
