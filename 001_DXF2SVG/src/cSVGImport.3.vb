@@ -172,7 +172,7 @@ Partial Friend Class cSVGImport
             m_DefUnit = vbNullString
         End If
         If UCase(m_xmlDoc.DocumentElement.ChildNodes.Item(0).Name) = "STYLE" Then
-            m_sGenStyle = m_xmlDoc.DocumentElement.ChildNodes.Item(0).Value
+            m_sGenStyle = m_xmlDoc.DocumentElement.ChildNodes.Item(0).InnerText
         End If
         If sViewBox = vbNullString Then
             ' If the first child has no viewBox, this line raises an error, the handler skips it,

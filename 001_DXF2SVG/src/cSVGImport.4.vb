@@ -527,6 +527,9 @@ ErrHndl:
                         End If
                         sPoints = oXmlElm.GetAttribute("points")
                         If GetPoints(sPoints, dX, dY) Then
+                            ' The first point is repeated at the end, so the polygon is closed.
+                            ReDim Preserve dX(UBound(dX) + 1) : ReDim Preserve dY(UBound(dY) + 1)
+                            dX(UBound(dX)) = dX(1) : dY(UBound(dY)) = dY(1)
                             IDs(1) = ImportShapeToAvax(dX, dY, FillRGB, lPattern, StrokeRGB,
                                 StrokeWidth, lLineStIn, dOpacity, mat2d)
                         End If

@@ -235,7 +235,7 @@ Partial Friend Class cSVGImport
                         SVGValY = m_FontSize * Val(sStr)
                     End If
                 Case "px"
-                    SVGValY = Val(sStr) * dbDefUnit
+                    SVGValY = Val(sStr) * 0.028 * dbDefUnit
                 Case "pt"
                     SVGValY = Val(sStr) * 0.035277777777777776 * dbDefUnit
                 Case "pc"
@@ -358,19 +358,20 @@ ScanAgain:
                         hEnd = InStr(hStart + 1, sTransform, ")")
                         If hEnd <> 0 Then
                             sArg = Trim(Mid(sTransform, hStart + 1, hEnd - hStart - 1))
-                            ' The SVG angle is negated before use.
-                            dbAngle = -Val(sArg)
+                            Replacement(sArg, ",", sep)
+                            Replacement(sArg, "  ", " ")
+                            ' The SVG angle is negated before use. rotate(a cx cy) turns about
+                            ' (cx, cy), rotate(a) about the origin.
+                            nTransCnt = GetToken(sArg, ArgList, sep)
+                            dbAngle = -Val(ArgList(1))
                             x = 0
                             y = 0
-                            ' The pivot is where the origin lands under the current mat2d, so the
-                            ' rotation is about the current origin, not the drawing origin.
-                            Call oMath1.Transform2xy(x, y, mat2d)
+                            If nTransCnt = 3 Then x = ToAvaxX(SVGValX(ArgList(2))) : y = ToAvaxY(SVGValY(ArgList(3)))
                             oMath1.MATidn(mat2d_1)
                             oMath1.Rot2dMat(dbAngle, x, y, nPosCnt, mat2d_1)
-                            ' Rotate and scale multiply with mat2d first, while translate, skew
-                            ' and matrix put mat2d_1 first. Swapping this order changes the
-                            ' result.
-                            oMath1.MATmul(mat2d, mat2d_1, nPosCnt)
+                            ' Like every transform here, the new matrix goes before mat2d, so the
+                            ' transforms of a list apply right to left, as in SVG.
+                            oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
                             oMath1.MATputRes(mat2d, nPosCnt)
                             AnalyzeTransform = True
 
@@ -422,10 +423,9 @@ ScanAgain:
                             If (Not dbSx = 1) Or (Not dbSy = 1) Then
                                 x = 0
                                 y = 0
-                                Call oMath1.Transform2xy(x, y, mat2d)
                                 oMath1.MATidn(mat2d_1)
                                 oMath1.Scale2dMat(dbSx, dbSy, x, y, nPosCnt, mat2d_1)
-                                oMath1.MATmul(mat2d, mat2d_1, nPosCnt)
+                                oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
                                 oMath1.MATputRes(mat2d, nPosCnt)
                                 AnalyzeTransform = True
                             End If
@@ -520,13 +520,13 @@ ScanAgain:
                             Replacement(sArg, "  ", " ")
                             Replacement(sArg, ",", sep)
                             ' matrix(a b c d e f) needs exactly six values. a to d fill the upper
-                            ' 2 x 2 block column-wise, and e and f go into row 3 as the
-                            ' translation.
+                            ' 2 x 2 block row-wise, and e and f go into row 3 as the translation.
+                            ' b, c and f change sign with the y axis.
                             If GetToken(sArg, ArgList, sep) = 6 Then
                                 oMath1.MATidn(mat2d_1)
                                 mat2d_1(1, 1) = Val(ArgList(1))
-                                mat2d_1(2, 1) = Val(ArgList(2))
-                                mat2d_1(1, 2) = Val(ArgList(3))
+                                mat2d_1(1, 2) = ToAvaxY(Val(ArgList(2)))
+                                mat2d_1(2, 1) = ToAvaxY(Val(ArgList(3)))
                                 mat2d_1(2, 2) = Val(ArgList(4))
                                 mat2d_1(3, 1) = ToAvaxX(Val(ArgList(5)))
                                 mat2d_1(3, 2) = ToAvaxY(Val(ArgList(6)))

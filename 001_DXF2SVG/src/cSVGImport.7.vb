@@ -17,25 +17,22 @@ Partial Friend Class cSVGImport
 		Replacement(sPoints, vbCr, " ")
 		Replacement(sPoints, vbLf, " ")
 		Replacement(sPoints, Chr(9), " ")
+		Replacement(sPoints, ",", " ")
 		Replacement(sPoints, "  ", " ")
-		Replacement(sPoints, ", ", ",")
-		' Tokens are separated by spaces, and commas split x from y. Each whitespace form is
-		' turned into a space first, and ", " is collapsed, so "10, 20" stays one token. Tokens
-		' that do not split into exactly two parts are skipped.
-		i = GetToken(sPoints, vPoints, " ")
+		' Commas and whitespace all become single spaces and the numbers are read in pairs, so
+		' "10,20 30,40" and "10 20 30 40" give the same points. An odd last number is skipped.
+		i = GetToken(Trim(sPoints), vPoints, " ")
 		' The arrays are 1-based, and index 0 is unused. They are trimmed to the number of points
 		' actually read, which is also the return value. An empty string returns 0 and leaves the
 		' arrays untouched.
 		ReDim xV(i) : ReDim yV(i)
 		If i = 0 Then GetPoints = 0 : Exit Function
-		For j = 1 To i
-			If GetToken(vPoints(j), sPoint, ",") = 2 Then
-				lPoints = lPoints + 1
-				xV(lPoints) = SVGValX(sPoint(1))
-				yV(lPoints) = SVGValY(sPoint(2))
-				xV(lPoints) = ToAvaxX(xV(lPoints))
-				yV(lPoints) = ToAvaxY(yV(lPoints))
-			End If
+		For j = 1 To i - 1 Step 2
+			lPoints = lPoints + 1
+			xV(lPoints) = SVGValX(vPoints(j))
+			yV(lPoints) = SVGValY(vPoints(j + 1))
+			xV(lPoints) = ToAvaxX(xV(lPoints))
+			yV(lPoints) = ToAvaxY(yV(lPoints))
 		Next j
 		ReDim Preserve xV(lPoints) : ReDim Preserve yV(lPoints)
 		GetPoints = lPoints

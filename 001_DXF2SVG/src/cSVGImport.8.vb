@@ -489,6 +489,7 @@ L0:
     Dim i, iTot As Integer
 
     iTot = UBound(xp)
+    oPolyline.ColorIndex = iClr
 
     ' Vertices are read from index 1 to UBound(xp). Index 0 is skipped, and yp and zp need at
     ' least as many elements as xp.
@@ -510,6 +511,7 @@ L0:
     Dim i, iTot As Integer
 
     iTot = UBound(xV)
+    oPolyline.ColorIndex = iClr
 
     For i = 1 To iTot
       oMath1.Transform2xy(xV(i), yV(i), mat2d)
@@ -524,13 +526,14 @@ L0:
   Private Function Add_Line(ByVal x1 As Double, ByVal y1 As Double, ByVal z1 As Double, ByVal x2 As Double, ByVal y2 As Double, ByVal z2 As Double, ByVal iClr As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByVal sProp() As String, ByRef mat2d(,) As Double) As Integer
     oLine = New DXFWriter.cLine
     oMath1.Transform2xy(x1, y1, mat2d)
+    oMath1.Transform2xy(x2, y2, mat2d)
     oLine.x1 = x1
     oLine.y1 = y1
     oLine.z1 = z1
     oLine.x2 = x2
     oLine.y2 = y2
     oLine.z2 = z2
-    oLine.ColorIndex = 1
+    oLine.ColorIndex = iClr
     oDrawing.InsertLine(oLine)
     m_Handle = m_Handle + 1
 
@@ -543,7 +546,7 @@ L0:
     oCircle.x = x
     oCircle.y = y
     oCircle.z = z
-    oCircle.r = r
+    oCircle.r = oMath1.TransformR(r, mat2d)
     oCircle.ColorIndex = iClr
     oDrawing.InsertCircle(oCircle)
     m_Handle = m_Handle + 1
@@ -557,8 +560,8 @@ L0:
     oEllipse.x = x
     oEllipse.y = y
     oEllipse.z = z
-    oEllipse.aR = aR
-    oEllipse.bR = bR
+    oEllipse.aR = oMath1.TransformR(aR, mat2d)
+    oEllipse.bR = oMath1.TransformR(bR, mat2d)
     oEllipse.ColorIndex = iClr
     oDrawing.InsertEllipse(oEllipse)
     m_Handle = m_Handle + 1
