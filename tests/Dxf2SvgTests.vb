@@ -1,24 +1,60 @@
+Imports System.Xml
 Imports DXF2SVG
 
 Public Class Dxf2SvgTests
-    Private Shared Function Convert(ParamArray lines() As String) As String
-        Dim dir As String = NewFolder()
-        Dim dxf As String = WriteDxf(dir, lines)
-        Dim svg As String = Path.Combine(dir, "out.svg")
-        Using New DemoBox
-            Assert.True(New cDXF2SVG().ConvertDXF2SVG(dxf, svg, 10, 10))
-        End Using
-        Return File.ReadAllText(svg)
+    Private Shared ReadOnly LineAndCircle() As String = {"0", "SECTION", "2", "ENTITIES",
+        "0", "LINE", "8", "0", "10", "0", "20", "0", "11", "10", "21", "5",
+        "0", "CIRCLE", "8", "0", "10", "5", "20", "5", "40", "2",
+        "0", "ENDSEC", "0", "EOF"}
+
+    Private Shared Function Attr(doc As XmlDocument, element As String, name As String) As Double
+        Return Double.Parse(doc.GetElementsByTagName(element)(0).Attributes(name).Value, Globalization.CultureInfo.InvariantCulture)
     End Function
 
     <Fact>
-    Public Sub LineAndCircleReachTheSvg()
-        Dim t As String = Convert("0", "SECTION", "2", "ENTITIES",
-            "0", "LINE", "8", "0", "10", "0", "20", "0", "11", "10", "21", "5",
-            "0", "CIRCLE", "8", "0", "10", "5", "20", "5", "40", "2",
-            "0", "ENDSEC", "0", "EOF")
-        Console.WriteLine(t)
-        Assert.Contains("<line", t)
-        Assert.Contains("<circle", t)
+    Public Sub LineAndCircleReachTheSvgMirrored()
+        Dim dir As String = NewFolder()
+        Dim svg As String = Path.Combine(dir, "out.svg")
+        Using New DemoBox
+            Assert.True(New cDXF2SVG().ConvertDXF2SVG(WriteDxf(dir, LineAndCircle), svg, 10, 10))
+        End Using
+        Dim doc As New XmlDocument With {.XmlResolver = Nothing}
+        doc.Load(svg)
+        ' y grows downwards in SVG: the line's end (10, 5) lies 5 above its start, level with the circle's centre.
+        Assert.Equal(10, Attr(doc, "line", "x2") - Attr(doc, "line", "x1"))
+        Assert.Equal(5, Attr(doc, "line", "y1") - Attr(doc, "line", "y2"), 6)
+        Assert.Equal(5, Attr(doc, "circle", "cx"))
+        Assert.Equal(Attr(doc, "line", "y2"), Attr(doc, "circle", "cy"), 6)
+        Assert.Equal(2, Attr(doc, "circle", "r"))
+        Assert.Contains("DEMO MODE", doc.DocumentElement.InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub BadArgumentsGiveFalse()
+        Dim dir As String = NewFolder()
+        Dim dxf As String = WriteDxf(dir, LineAndCircle)
+        Dim svg As String = Path.Combine(dir, "out.svg")
+        Dim c As New cDXF2SVG
+        Assert.False(c.ConvertDXF2SVG(Path.Combine(dir, "missing.dxf"), svg, 10, 10))
+        Assert.False(c.ConvertDXF2SVG("", svg, 10, 10))
+        Assert.False(c.ConvertDXF2SVG(dxf, svg, 0, 10))
+        Assert.False(File.Exists(svg))
+        Assert.False(c.ConvertSVG2DXF(Path.Combine(dir, "missing.svg"), Path.Combine(dir, "out.dxf")))
+        Assert.False(c.ConvertSVG2DXF(dxf, ""))
+    End Sub
+
+    <Fact>
+    Public Sub AnInvalidSerialGivesFalseAndDemoMode()
+        Dim dir As String = NewFolder()
+        Dim c As New cDXF2SVG
+        Assert.False(c.UnLock("NOT-A-SERIAL"))
+        Dim svg As String = Path.Combine(dir, "out.svg")
+        Using box As New DemoBox
+            Assert.True(c.ConvertDXF2SVG(WriteDxf(dir, LineAndCircle), svg, 10, 10))
+            Assert.Equal(1, box.Closed)
+        End Using
+        Dim doc As New XmlDocument With {.XmlResolver = Nothing}
+        doc.Load(svg)
+        Assert.Contains("DEMO MODE", doc.DocumentElement.InnerText)
     End Sub
 End Class
