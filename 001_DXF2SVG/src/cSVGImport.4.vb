@@ -437,7 +437,7 @@ ErrHndl:
                 sFontSize = oXmlElm.GetAttribute("font-size")
                 If Len(sFontSize) Then
                     If InStr(sFontSize, "pt") Then
-                        FontSize = pFontSize(SVGValY(sFontSize))
+                        FontSize = pFontSize(Val(sFontSize))
                     Else
                         FontSize = SVGValY(sFontSize)
                     End If

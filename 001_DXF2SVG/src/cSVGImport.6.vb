@@ -570,7 +570,7 @@ err_:
 
 
                 If InStr(s, "pt") Then
-                    FontSize = pFontSize(SVGValY(s))
+                    FontSize = pFontSize(Val(s))
                 Else
                     FontSize = SVGValY(s)
                     ' Non-pt sizes are divided by 0.9, so 9 becomes 10.

@@ -610,8 +610,7 @@ GetBound:
 								' The first span whose size differs sets TextSizeH to its ratio to
 								' the base height and is written as "<s1>". Later sizes are
 								' written relative to that ratio. With base 10 and a first span of
-								' 20, the ratio is 2, and a later span of 30 gives "<s15>". The
-								' final font height below is this ratio divided by ScaleH.
+								' 20, the ratio is 2, and a later span of 30 gives "<s15>".
 								If (TextSizeH = 0) Then
 									TextSizeH = AfterHeight / sFontHeight
 									sTextH = "1"
@@ -641,11 +640,7 @@ GetBound:
 			End If
 		Next lCount
 		sFlags = 0
-		If (TextSizeH <> 0) Then
-			sFontHeight = TextSizeH / ScaleH
-		Else
-			sFontHeight = sFontHeight / ScaleH
-		End If
+		sFontHeight = sFontHeight / ScaleH
 		If iRotFlags = 1 Then
 			' The angle is recovered from the matrix only when a rotation was built; otherwise it
 			' is 0.
@@ -654,7 +649,7 @@ GetBound:
 			sAngle = 0
 		End If
 		TextSizeW = 0
-		ImportDocumentToAvax = Add_ShapeDocument(sFinalDocumentItem, x, y, _elevation, TextSizeW, sFontHeight, sAngle, sProp, TextFontNumber, iFillType, iStrokeWidth, sFlags, iLayer, lHeight, mat2d)
+		ImportDocumentToAvax = Add_ShapeDocument(sFinalDocumentItem, firstspanx, y, _elevation, TextSizeW, sFontHeight, sAngle, sProp, TextFontNumber, iFillType, iStrokeWidth, sFlags, iLayer, lHeight, mat2d)
 		MainExplodeStr()
 
 		'restore saved flag values

@@ -401,15 +401,18 @@ L0:
     fUnlocked = _dxf.UnLock("YOUR-DXFWRITER-UNLOCK-KEY")
 
     Dim iTot As Long
-    ' Only entries 1 and 2 are filled; slot 0 is left empty.
     Dim Fonts(2) As String
-    Fonts(1) = "Arial"
-    Fonts(2) = "Times New Roman"
-
-    _dxf.SetFonts(Fonts, iTot)
     Dim xMin, yMin, zMin As Double
     Dim iResult() As String
     Call ImportSVGFile(sSVGFile, xMin, yMin, zMin, iResult)
+
+    ' The importer's font table (fonts the SVG names are numbered from 9 up) becomes the STYLE
+    ' table written at Save, so each FONTn a TEXT names stands in it. Slots 1 and 2 are Arial and
+    ' Times New Roman; slot 0 is left empty.
+    GetFonts(Fonts, Nothing)
+    Fonts(1) = "Arial"
+    Fonts(2) = "Times New Roman"
+    _dxf.SetFonts(Fonts, iTot)
 
     ' The watermark is added after the import, so it is the last entity placed in the drawing.
     If ModGen.fDemoMode = True Then
@@ -463,9 +466,18 @@ L0:
   End Function
   Private Function Add_Text(ByVal sText As String, ByVal X As Double, ByVal Y As Double, ByVal Z As Double, ByVal scalX As Double, ByVal scalY As Double, ByVal iTrns As Short, ByVal trns33(,) As Double, ByVal iFontNumber As Short, ByVal iClr As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByVal sProp() As String, ByRef mat2d(,) As Double) As Integer
 
+    oText = New DXFWriter.cText
     oMath1.Transform2xy(X, Y, mat2d)
-
-
+    oText.Text = sText
+    oText.x = X
+    oText.y = Y
+    oText.z = Z
+    oText.Height = scalY * c_TextInitHeight
+    If iTrns = 1 Then oText.Angle = oMath1.GetTransformationAngle(trns33)
+    oText.Angle = oMath1.TransformAngle(oText.Angle, mat2d)
+    oText.FontIndex = iFontNumber
+    oText.ColorIndex = iClr
+    oDrawing.InsertText(oText)
     m_Handle = m_Handle + 1
     Add_Text = m_Handle
   End Function
@@ -567,7 +579,45 @@ L0:
   End Function
 
   Private Function Add_ShapeDocument(ByVal sRichText As String, ByVal x1 As Double, ByVal y1 As Double, ByVal z1 As Double, ByVal DocumentWidth As Double, ByVal sFontHeight As Double, ByVal Angle As Double, ByVal sProp() As String, ByVal TextFontNumber As Integer, ByVal iParentClr As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByVal zOrder As Integer, ByRef mat2d(,) As Double) As Integer
-    oMath1.Transform2xy(x1, y1, mat2d)
+    Dim i, j As Integer
+    Dim sTag As String
+    Dim sRun As String = ""
+    Dim xOff, yBase, px, py As Double
+    ' Each <x..> or <dy..> tag starts a run at x1 plus the x offset and at the baseline moved
+    ' down by dy. Other tags are dropped, and << and >> stand for < and >. The height comes
+    ' divided by ScaleH (0.3) and by the caller's SVGTextHeightFactor (0.9).
+    sRichText = sRichText & "<dy0>"
+    yBase = y1
+    i = 1
+    Do While i <= Len(sRichText)
+      sTag = Mid(sRichText, i, 2)
+      If sTag = "<<" Or sTag = ">>" Then
+        sRun = sRun & Left(sTag, 1) : i = i + 2
+      ElseIf Left(sTag, 1) = "<" Then
+        j = InStr(i, sRichText, ">")
+        sTag = Mid(sRichText, i + 1, j - i - 1)
+        If (Left(sTag, 1) = "x" Or Left(sTag, 2) = "dy") And sRun <> "" Then
+          oText = New DXFWriter.cText
+          px = x1 + xOff : py = yBase
+          oMath1.Transform2xy(px, py, mat2d)
+          oText.Text = sRun
+          oText.x = px
+          oText.y = py
+          oText.z = z1
+          oText.Height = sFontHeight * c_TextInitHeight * SVGTextHeightFactor
+          oText.Angle = oMath1.TransformAngle(Angle, mat2d)
+          oText.FontIndex = TextFontNumber
+          oText.ColorIndex = iParentClr
+          oDrawing.InsertText(oText)
+          sRun = ""
+        End If
+        If Left(sTag, 1) = "x" Then xOff = Val(Mid(sTag, 2))
+        If Left(sTag, 2) = "dy" Then yBase = yBase - Val(Mid(sTag, 3))
+        i = j + 1
+      Else
+        sRun = sRun & Left(sTag, 1) : i = i + 1
+      End If
+    Loop
     m_Handle = m_Handle + 1
 
     Add_ShapeDocument = m_Handle
