@@ -22,8 +22,11 @@ Module Program
                 d.InsertText(New cText With {.Text = "Hello", .x = 10, .y = 60, .Height = 5})
                 dxf.InsertEntities(d)
                 Console.WriteLine("Save: " & dxf.Save(args(1)))
+            Case "about"
+                Call New cDXF().About()
+                Console.WriteLine("About: closed")
             Case Else
-                Console.WriteLine("usage: example d2s IN.dxf OUT.svg | s2d IN.svg OUT.dxf | dxf OUT.dxf")
+                Console.WriteLine("usage: example d2s IN.dxf OUT.svg | s2d IN.svg OUT.dxf | dxf OUT.dxf | about")
                 Return 2
         End Select
         Return 0
