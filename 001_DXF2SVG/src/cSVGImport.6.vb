@@ -31,6 +31,7 @@ Partial Friend Class cSVGImport
         Dim ArZ() As Double
         Dim ArcSegment As Integer
         Dim pxV() As Double, pyV() As Double
+        Dim sCmd As String, np As Integer, ox, oy As Double
 
         Dim ln As Integer
         Dim dblLineWidth As Double = 100
@@ -78,6 +79,8 @@ Partial Friend Class cSVGImport
             ' ------------------------------
             ' Replace all commas with spaces.
             Replacement(sLeft, ",", s)
+            ' Tabs, line breaks and runs of spaces become one space, so GetToken gives no empty tokens.
+            sLeft = RegularExpressions.Regex.Replace(sLeft, "\s+", s)
             ' Splits signs off numbers so "10-20" becomes two tokens; "10,-20" first turns into
             ' "10  -20" and the next line collapses it back to one space.
             Replacement(sLeft, "-", s & "-")
@@ -95,22 +98,9 @@ Partial Friend Class cSVGImport
                     'Draws a line from the current point to the given (x,y) coordinate, which becomes the new current point.
                     'A second moveto in the middle of a path is implicitly a lineto command. Implicit lineto commands are also created when the coordinate list for a moveto command contains more than one coordinate.
                     CountElement = GetToken(sLeft, sToken, s)
-                    ' A moveto while points are pending ends the current subpath. Those points are
-                    ' converted with ToAvaxX/Y and stored as a separate shape before the new
-                    ' subpath starts.
-                    If SegmentPath(1, ln) = 77 And iToken > 0 Then
-
-                        For pNumerElement = 1 To iToken
-                            Px(pNumerElement) = ToAvaxX(Px(pNumerElement))
-                            Py(pNumerElement) = ToAvaxY(Py(pNumerElement))
-                        Next
-                        ReDim Preserve h(UBound(h) + 1)
-                        h(UBound(h)) = ImportShapeToAvax(Px, Py, FillRGB, fClose, StrokeRGB, StrokeWidth, iStyle, dblLineWidth, mat2d)
-
-                        iToken = 0
-                        ReDim Px(1000)
-                        ReDim Py(1000)
-                    End If
+                    ' A moveto while points are pending ends the current subpath, which is stored
+                    ' as a separate shape before the new subpath starts.
+                    If SegmentPath(1, ln) = 77 Then GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
 
                     ' With an odd number of values, only the first pair is kept, or nothing if
                     ' there is a single value. For example, 5 values keep 1 pair and 1 value keeps
@@ -128,8 +118,7 @@ Partial Friend Class cSVGImport
                         tmpY = SVGValY(sToken(pNumerElement + 1))
                         iToken = iToken + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken)
-                        ReDim Preserve Py(iToken)
+                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
 
                         Px(iToken) = tmpX
                         Py(iToken) = tmpY
@@ -140,6 +129,7 @@ Partial Friend Class cSVGImport
                     'Draws a line from the current point to the given (x,y) coordinate, which becomes the new current point.
                     'A second moveto in the middle of a path is implicitly a lineto command. Implicit lineto commands are also created when the coordinate list for a moveto command contains more than one coordinate.
                     CountElement = GetToken(sLeft, sToken, s)
+                    If SegmentPath(1, ln) = 109 Then GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
 
                     If CountElement Mod 2 <> 0 Then
                         If CountElement > 2 Then
@@ -156,8 +146,7 @@ Partial Friend Class cSVGImport
                         tmpY = tmpY + SVGValY(sToken(pNumerElement + 1))
                         iToken = iToken + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken)
-                        ReDim Preserve Py(iToken)
+                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
 
                         Px(iToken) = tmpX
                         Py(iToken) = tmpY
@@ -180,8 +169,7 @@ Partial Friend Class cSVGImport
 
                         iToken = iToken + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken)
-                        ReDim Preserve Py(iToken)
+                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
 
                         Px(iToken) = tmpX
                         Py(iToken) = tmpY
@@ -202,8 +190,7 @@ Partial Friend Class cSVGImport
 
                         iToken = iToken + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken)
-                        ReDim Preserve Py(iToken)
+                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
 
                         Px(iToken) = tmpX
                         Py(iToken) = tmpY
@@ -226,43 +213,32 @@ Partial Friend Class cSVGImport
                     End If
 
                     For pNumerElement = 1 To CountElement Step 7
+                        cpX = tmpX
+                        cpY = tmpY
 
+                        'X and y coordinates to define the endpoint of the path segment.
+                        If SegmentPath(1, ln) = 65 Then
+                            tmpX = SVGValX(sToken(pNumerElement + 5))
+                            tmpY = SVGValY(sToken(pNumerElement + 6))
+                        Else
+                            tmpX = tmpX + SVGValX(sToken(pNumerElement + 5))
+                            tmpY = tmpY + SVGValY(sToken(pNumerElement + 6))
+                        End If
 
                         ' Only arcs with equal, nonzero radii and zero rotation are approximated
-                        ' by points. Any other arc appends one point at tmpX, tmpY.
-                        If Val(sToken(1)) = Val(sToken(2)) And Val(sToken(1)) <> 0 And Val(sToken(3)) = 0 Then
+                        ' by points. Any other arc appends its end point alone.
+                        If Val(sToken(pNumerElement)) = Val(sToken(pNumerElement + 1)) And Val(sToken(pNumerElement)) <> 0 And Val(sToken(pNumerElement + 2)) = 0 Then
                             'building a circle
-                            cpX = tmpX
-                            cpY = tmpY
-
-                            'X and y coordinates to define the endpoint of the path segment.
-                            If SegmentPath(1, ln) = 65 Then
-                                cx = SVGValX(sToken(6))
-                                cy = SVGValY(sToken(7))
-                            Else
-                                cx = tmpX + SVGValX(sToken(6))
-                                cy = tmpY + SVGValY(sToken(7))
-                            End If
-
-                            tmpX = cx
-                            tmpY = cy
-
-                            ' Here (rx, ry) is a point, not the radii. It is a corner of the box
-                            ' spanned by the start and end points, picked by token 4, the
-                            ' large-arc flag in SVG argument order.
-                            If sToken(4) = 1 Then
-                                rx = cx
-                                ry = cpY
-
-                            Else
-                                rx = cpX
-                                ry = cy
-                            End If
-
-                            ' The radius is the distance from the end point to that corner, which
-                            ' is the x or y offset. Start (0,0), end (10,10) and flag 1 give
-                            ' corner (10,0) and radius 10.
-                            oMath1.Distance(cx, cy, rx, ry, radius)
+                            radius = SVGValX(sToken(pNumerElement))
+                            ' (cx, cy) is half the chord. The centre (rx, ry) lies on the chord's
+                            ' perpendicular bisector, on the side the large-arc and sweep flags select
+                            ' (the SVG rule); a radius shorter than half the chord grows to it.
+                            cx = (tmpX - cpX) / 2
+                            cy = (tmpY - cpY) / 2
+                            rx = Math.Sqrt(Math.Max(0, radius ^ 2 / (cx ^ 2 + cy ^ 2) - 1))
+                            If Val(sToken(pNumerElement + 3)) = Val(sToken(pNumerElement + 4)) Then rx = -rx
+                            ry = cpY + cy + rx * cx
+                            rx = cpX + cx - rx * cy
                             Dim LenArc As Double
                             If ArcSegmentsLength <> 0 Then
                                 LenArc = 6.28385308 * radius
@@ -276,14 +252,15 @@ Partial Friend Class cSVGImport
                             End If
 
 
-                            If oMath1.GetArcVertices(cx, cy, cpX, cpY, rx, ry, Ciclesector, ArX, ArY, ArZ, True) Then
-
-                                ' Arc vertices are appended in reverse order, and the last vertex
-                                ' is skipped.
-                                For ArcSegment = UBound(ArX) - 1 To 1 Step -1
+                            ' GetArcVertices runs counter-clockwise (by rising angle) from its first
+                            ' point to its second, which in SVG's y-down axes is the sweep-flag 1
+                            ' direction. For flag 0 it runs from the end to the start and is read
+                            ' backwards. The start point, stored already, is skipped.
+                            k = Val(sToken(pNumerElement + 4))
+                            If oMath1.GetArcVertices(IIf(k, cpX, tmpX), IIf(k, cpY, tmpY), IIf(k, tmpX, cpX), IIf(k, tmpY, cpY), rx, ry, Ciclesector, ArX, ArY, ArZ, False) Then
+                                For ArcSegment = IIf(k, 2, UBound(ArX) - 1) To IIf(k, UBound(ArX), 1) Step 2 * k - 1
                                     iToken = iToken + 1
-                                    If iToken > 1000 Then ReDim Preserve Px(iToken)
-                                    ReDim Preserve Py(iToken)
+                                    If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
                                     Px(iToken) = ArX(ArcSegment)
                                     Py(iToken) = ArY(ArcSegment)
 
@@ -294,8 +271,7 @@ Partial Friend Class cSVGImport
                         Else
                             iToken = iToken + 1
 
-                            If iToken > 1000 Then ReDim Preserve Px(iToken)
-                            ReDim Preserve Py(iToken)
+                            If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
 
                             Px(iToken) = tmpX
                             Py(iToken) = tmpY
@@ -303,34 +279,68 @@ Partial Friend Class cSVGImport
 
 
                     Next pNumerElement
-                Case 67, 99
+                Case 67, 99, 81, 113, 84, 116, 83, 115
                     'C - curve command
                     'Draws a cubic Bezier curve from the current point to (x,y) using (x1,y1) as the control point at the beginning of the curve and (x2,y2) as the control point at the end of the curve.
+                    'Q - quadratic curve command
+                    'Draws a quadratic Bezier curve from the current point to (x,y) using (x1,y1) as the control point.
+                    'T - smooth quadratic curve command
+                    'Draws a quadratic Bezier curve from the current point to (x,y). The control point is assumed to be the reflection of the control point on the previous command relative to the current point. (If there is no previous command or if the previous command was not a Q, q, T or t, assume the control point is coincident with the current point.)
+                    'S - smooth curve command
+                    'Draws a cubic Bezier curve from the current point to (x,y). The first control point is assumed to be the reflection of the second control point on the previous command relative to the current point. (If there is no previous command or if the previous command was not an C, c, S or s, assume the first control point is coincident with the current point.) (x2,y2) is the second control point (i.e., the control point at the end of the curve).
+                    'Lowercase letters are relative.
                     CountElement = GetToken(sLeft, sToken, s)
+                    sCmd = UCase(Chr(SegmentPath(1, ln)))
+                    ' Values per segment: C 6, S and Q 4, T 2.
+                    np = IIf(sCmd = "C", 6, IIf(sCmd = "T", 2, 4))
+                    ' (cpX, cpY) is the control point S and T reflect; after a command of another
+                    ' kind it is the current point.
+                    If InStr(IIf(sCmd = "S", "CS", "QT"), UCase(Chr(SegmentPath(1, ln - 1)))) = 0 Then cpX = tmpX : cpY = tmpY
 
-                    ReDim pxV(CInt(CountElement / 2))
-                    ReDim pyV(CInt(CountElement / 2))
-                    k = 0
-                    For pNumerElement = 1 To CountElement Step 2
-                        k = k + 1
-                        ' Curve coordinates are read with Val, without the SVGValX conversion used
-                        ' by the other commands.
-                        pxV(k) = Val(sToken(pNumerElement))
-                        pyV(k) = Val(sToken(pNumerElement + 1))
-
+                    ' pxV/pyV get the current point, then per segment the two control points of a
+                    ' cubic curve and the end point, which becomes the current point.
+                    ReDim pxV(3 * (CountElement \ np) + 1)
+                    ReDim pyV(UBound(pxV))
+                    pxV(1) = tmpX
+                    pyV(1) = tmpY
+                    k = 1
+                    For pNumerElement = 1 To CountElement - np + 1 Step np
+                        ' Lowercase (relative) values add the segment's start point.
+                        If SegmentPath(1, ln) > 96 Then ox = tmpX : oy = tmpY Else ox = 0 : oy = 0
+                        If sCmd = "C" Then
+                            pxV(k + 1) = ox + SVGValX(sToken(pNumerElement))
+                            pyV(k + 1) = oy + SVGValY(sToken(pNumerElement + 1))
+                        Else
+                            pxV(k + 1) = 2 * tmpX - cpX
+                            pyV(k + 1) = 2 * tmpY - cpY
+                        End If
+                        If np > 2 Then
+                            cpX = ox + SVGValX(sToken(pNumerElement + np - 4))
+                            cpY = oy + SVGValY(sToken(pNumerElement + np - 3))
+                        Else
+                            cpX = pxV(k + 1)
+                            cpY = pyV(k + 1)
+                        End If
+                        pxV(k + 2) = cpX
+                        pyV(k + 2) = cpY
+                        pxV(k + 3) = ox + SVGValX(sToken(pNumerElement + np - 2))
+                        pyV(k + 3) = oy + SVGValY(sToken(pNumerElement + np - 1))
+                        If sCmd = "Q" Or sCmd = "T" Then
+                            ' A quadratic curve is the cubic one with the control points
+                            ' P0 + 2/3(P1 - P0) and P2 + 2/3(P1 - P2).
+                            pxV(k + 1) = tmpX + 2 / 3 * (cpX - tmpX)
+                            pyV(k + 1) = tmpY + 2 / 3 * (cpY - tmpY)
+                            pxV(k + 2) = pxV(k + 3) + 2 / 3 * (cpX - pxV(k + 3))
+                            pyV(k + 2) = pyV(k + 3) + 2 / 3 * (cpY - pyV(k + 3))
+                        End If
+                        k = k + 3
+                        tmpX = pxV(k)
+                        tmpY = pyV(k)
                     Next
                     If CulbeVertices(AvaxPolylineType.Bezier_pt, pxV, pyV, ArX, ArY, ArZ, avIndex) = True Then
 
-
-                        CountElement = UBound(ArX)
-
-                        ' If the curve ends on its first vertex, that vertex is dropped so the
-                        ' point list does not repeat it.
-                        If ArX(UBound(ArX)) = ArX(1) And ArY(UBound(ArY)) = ArY(1) Then
-                            CountElement = CountElement - 1
-                        End If
-
-                        For pNumerElement = 1 To CountElement
+                        ' The first vertex is the current point, stored already.
+                        For pNumerElement = 2 To UBound(ArX)
 
                             iToken = iToken + 1
 
@@ -344,21 +354,6 @@ Partial Friend Class cSVGImport
                         Next
                     End If
 
-                Case 81, 113 '"Q"
-                    'Q - quadratic curve command
-                    'Draws a quadratic Bezier curve from the current point to (x,y) using (x1,y1) as the control point.
-
-                Case 84, 116 '"t"
-                    'T - smooth quadratic curve command
-                    'Draws a quadratic Bezier curve from the current point to (x,y). The control point is assumed to be the reflection of the control point on the previous command relative to the current point. (If there is no previous command or if the previous command was not a Q, q, T or t, assume the control point is coincident with the current point.)
-                    '"T" = absolute
-                    '"t" = relative
-
-                Case 83, 115 ' s 
-                    'S - smooth curve command
-                    'Draws a cubic Bezier curve from the current point to (x,y). The first control point is assumed to be the reflection of the second control point on the previous command relative to the current point. (If there is no previous command or if the previous command was not an C, c, S or s, assume the first control point is coincident with the current point.) (x2,y2) is the second control point (i.e., the control point at the end of the curve).
-                    '"S" = absolute
-                    '"s" = relative
                 Case 90, 122
                     'Z and z - closepath command
                     'Connects the current point with the initial point of the current subpath, closing the current subpath
@@ -370,8 +365,7 @@ Partial Friend Class cSVGImport
                         tmpY = Py(1)
 
                         iToken = iToken + 1
-                        If iToken > 1000 Then ReDim Preserve Px(iToken)
-                        ReDim Preserve Py(iToken)
+                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
                         Px(iToken) = tmpX
                         Py(iToken) = tmpY
                         ' Appends the start point to close the ring, then stores the subpath as a
@@ -391,8 +385,27 @@ err_:
         Resume Next
     End Function
 
+    ''' <summary>
+    ''' Fills xV/yV/zV from index 1 with points on cubic Bezier curves: pxV/pyV hold the start point
+    ''' at 1, then three points (two control points and the end) per curve, each curve starting
+    ''' where the one before ends. Each curve gets c_CircleSectors / 4 steps. Only Bezier_pt is
+    ''' asked for.
+    ''' </summary>
     Private Function CulbeVertices(ByRef PolylineType As AvaxPolylineType, ByRef pxV() As Double, ByRef pyV() As Double, ByRef xV() As Double, ByRef yV() As Double, ByRef zV() As Double, ByRef mIndex As Integer) As Boolean
-
+        Dim i, j, n As Integer
+        Dim t As Double
+        n = c_CircleSectors \ 4
+        ReDim xV(n * ((UBound(pxV) - 1) \ 3) + 1), yV(UBound(xV)), zV(UBound(xV))
+        xV(1) = pxV(1)
+        yV(1) = pyV(1)
+        For j = 1 To UBound(pxV) - 3 Step 3
+            For i = 1 To n
+                t = i / n
+                xV(n * (j \ 3) + i + 1) = (1 - t) ^ 3 * pxV(j) + 3 * (1 - t) ^ 2 * t * pxV(j + 1) + 3 * (1 - t) * t ^ 2 * pxV(j + 2) + t ^ 3 * pxV(j + 3)
+                yV(n * (j \ 3) + i + 1) = (1 - t) ^ 3 * pyV(j) + 3 * (1 - t) ^ 2 * t * pyV(j + 1) + 3 * (1 - t) * t ^ 2 * pyV(j + 2) + t ^ 3 * pyV(j + 3)
+            Next
+        Next
+        CulbeVertices = UBound(xV) > 1
     End Function
 
     Private Sub GS_Lab_AddPath(ByRef iPoint As Short, ByRef Px() As Double, ByRef Py() As Double, ByRef h() As Integer, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double)
