@@ -2193,7 +2193,7 @@ L0:
             xV(1) = Startx
             yV(1) = Starty
         End If
-        If xV(M1) <> Endx Or yV(M1) = Endy Then
+        If xV(M1) <> Endx Or yV(M1) <> Endy Then
             M1 = M1 + 1
             If M1 > AuxPoints Then
                 ReDim Preserve xV(M1), yV(M1), zV(M1)
