@@ -6,19 +6,9 @@ Public Class DimensionTests
 
     ''' <summary>Saves the drawing; gives back its entities of colour 3 (the dimension's), each as its group codes.</summary>
     Private Function Save(d As cDrawing) As List(Of Dictionary(Of String, String))
-        Dim dxf As New cDXF
-        dxf.InsertEntities(d)
-        Dim f As String = Path.Combine(NewFolder(), "out.dxf")
-        Using New DemoBox
-            Assert.True(dxf.Save(f))
-        End Using
-        m_Lines = File.ReadAllText(f).Split({vbCrLf}, StringSplitOptions.None)
-        Dim ents As New List(Of Dictionary(Of String, String))
-        For i As Integer = 0 To m_Lines.Length - 2 Step 2
-            If m_Lines(i).Trim() = "0" Then ents.Add(New Dictionary(Of String, String))
-            If ents.Count > 0 Then ents(ents.Count - 1)(m_Lines(i).Trim()) = m_Lines(i + 1)
-        Next
-        Return ents.Where(Function(e) e.ContainsKey("62") AndAlso e("62") = "3").ToList()
+        Dim t As String = SaveDxf(New cDXF, d)
+        m_Lines = t.Split({vbCrLf}, StringSplitOptions.None)
+        Return Entities(t).Where(Function(e) e.ContainsKey("62") AndAlso e("62") = "3").ToList()
     End Function
 
     Private Shared Function N(e As Dictionary(Of String, String), code As String) As Double

@@ -8,13 +8,7 @@ Public Class Dxf2SvgFaultTests
     End Function
 
     Private Shared Function ConvertWith(c As cDXF2SVG, ParamArray lines() As String) As String
-        Dim dir As String = NewFolder()
-        Dim dxf As String = WriteDxf(dir, lines)
-        Dim svg As String = Path.Combine(dir, "out.svg")
-        Using New DemoBox
-            Assert.True(c.ConvertDXF2SVG(dxf, svg, 10, 10))
-        End Using
-        Return File.ReadAllText(svg)
+        Return File.ReadAllText(ConvertDxf(c, lines))
     End Function
 
     ''' <summary>The end points of each &lt;line&gt;, as "x1 y1 x2 y2" in SVG units.</summary>

@@ -13,13 +13,8 @@ Public Class Dxf2SvgTests
 
     <Fact>
     Public Sub LineAndCircleReachTheSvgMirrored()
-        Dim dir As String = NewFolder()
-        Dim svg As String = Path.Combine(dir, "out.svg")
-        Using New DemoBox
-            Assert.True(New cDXF2SVG().ConvertDXF2SVG(WriteDxf(dir, LineAndCircle), svg, 10, 10))
-        End Using
         Dim doc As New XmlDocument With {.XmlResolver = Nothing}
-        doc.Load(svg)
+        doc.Load(ConvertDxf(New cDXF2SVG(), LineAndCircle))
         ' y grows downwards in SVG: the line's end (10, 5) lies 5 above its start, level with the circle's centre.
         Assert.Equal(10, Attr(doc, "line", "x2") - Attr(doc, "line", "x1"))
         Assert.Equal(5, Attr(doc, "line", "y1") - Attr(doc, "line", "y2"), 6)
@@ -45,14 +40,11 @@ Public Class Dxf2SvgTests
 
     <Fact>
     Public Sub AnInvalidSerialGivesFalseAndDemoMode()
-        Dim dir As String = NewFolder()
         Dim c As New cDXF2SVG
         Assert.False(c.UnLock("NOT-A-SERIAL"))
-        Dim svg As String = Path.Combine(dir, "out.svg")
-        Using box As New DemoBox
-            Assert.True(c.ConvertDXF2SVG(WriteDxf(dir, LineAndCircle), svg, 10, 10))
-            Assert.Equal(1, box.Closed)
-        End Using
+        Dim boxes As Integer
+        Dim svg As String = ConvertDxf(c, LineAndCircle, boxes)
+        Assert.Equal(1, boxes)
         Dim doc As New XmlDocument With {.XmlResolver = Nothing}
         doc.Load(svg)
         Assert.Contains("DEMO MODE", doc.DocumentElement.InnerText)

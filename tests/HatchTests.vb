@@ -14,30 +14,12 @@ Public Class HatchTests
     Private Shared Function Save(h As cLinearHatch) As String
         Dim d As New cDrawing
         Assert.True(d.InsertLinearHatch(h))
-        Dim dxf As New cDXF
-        dxf.InsertEntities(d)
-        Dim f As String = Path.Combine(NewFolder(), "hatch.dxf")
-        Using New DemoBox
-            Assert.True(dxf.Save(f))
-        End Using
-        Return File.ReadAllText(f)
+        Return SaveDxf(New cDXF, d)
     End Function
 
     ''' <summary>The LINE entities of a DXF text, each as {x1, y1, x2, y2}.</summary>
     Private Shared Function Lines(t As String) As List(Of Double())
-        Dim s() As String = t.Split({vbCrLf}, StringSplitOptions.None)
-        Dim r As New List(Of Double())
-        For i As Integer = 1 To s.Length - 1
-            If s(i) <> "LINE" OrElse s(i - 1).Trim <> "0" Then Continue For
-            Dim l(3) As Double
-            For j As Integer = i + 1 To s.Length - 2 Step 2
-                If s(j).Trim = "0" Then Exit For
-                Dim k As Integer = Array.IndexOf({"10", "20", "11", "21"}, s(j).Trim)
-                If k >= 0 Then l(k) = Val(s(j + 1))
-            Next
-            r.Add(l)
-        Next
-        Return r
+        Return Entities(t).Where(Function(e) e("0") = "LINE").Select(Function(e) {Val(e("10")), Val(e("20")), Val(e("11")), Val(e("21"))}).ToList()
     End Function
 
     Private Shared ReadOnly Square() As Double = {0, 0, 10, 0, 10, 10, 0, 10}

@@ -6,24 +6,17 @@ Public Class Svg2DxfPathTests
     ''' <summary>Converts an SVG with one path per d and returns each POLYLINE's vertices as
     ''' "x,y x,y ..." (rounded to 3 places).</summary>
     Private Shared Function Polylines(ParamArray d() As String) As List(Of String)
-        Dim dir As String = NewFolder()
-        Dim svg As String = Path.Combine(dir, "in.svg"), dxf As String = Path.Combine(dir, "out.dxf")
-        File.WriteAllText(svg, "<svg xmlns=""http://www.w3.org/2000/svg"" width=""100"" height=""100"" viewBox=""0 0 100 100"">" &
-            String.Concat(d.Select(Function(p) "<path fill=""none"" stroke=""black"" d=""" & p & """/>")) & "</svg>")
-        Using New DemoBox
-            Assert.True(New cDXF2SVG().ConvertSVG2DXF(svg, dxf))
-        End Using
-        Dim t() As String = File.ReadAllLines(dxf).Select(Function(l) l.Trim()).ToArray()
-        Dim r As New List(Of String), ent As String = "", x As Double
-        For i As Integer = 0 To t.Length - 2 Step 2
-            If t(i) = "0" Then ent = t(i + 1)
-            If ent = "POLYLINE" AndAlso t(i) = "0" Then r.Add("")
-            If ent <> "VERTEX" OrElse (t(i) <> "10" AndAlso t(i) <> "20") Then Continue For
-            Dim v As Double = Math.Round(Double.Parse(t(i + 1), Globalization.CultureInfo.InvariantCulture), 3) + 0.0
-            If t(i) = "10" Then x = v
-            If t(i) = "20" Then r(r.Count - 1) = (r.Last() & " " & String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1}", x, v)).Trim()
+        Dim r As New List(Of String)
+        For Each e In Entities(ConvertSvg("<svg xmlns=""http://www.w3.org/2000/svg"" width=""100"" height=""100"" viewBox=""0 0 100 100"">" &
+                String.Concat(d.Select(Function(p) "<path fill=""none"" stroke=""black"" d=""" & p & """/>")) & "</svg>"))
+            If e("0") = "POLYLINE" Then r.Add("")
+            If e("0") = "VERTEX" Then r(r.Count - 1) = (r.Last() & " " & Rounded(e("10")) & "," & Rounded(e("20"))).Trim()
         Next
         Return r
+    End Function
+
+    Private Shared Function Rounded(v As String) As String
+        Return (Math.Round(Double.Parse(v, Globalization.CultureInfo.InvariantCulture), 3) + 0.0).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>True when every vertex lies at distance r from (cx, cy).</summary>

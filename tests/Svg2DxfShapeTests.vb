@@ -6,21 +6,14 @@ Public Class Svg2DxfShapeTests
     ''' (code 0) and the values of its codes 10/20/11/21/40/62, rounded to 2 places.
     ''' </summary>
     Private Shared Function Convert(body As String, Optional size As String = "width=""100"" height=""100"" viewBox=""0 0 100 100""") As List(Of Dictionary(Of String, String))
-        Dim dir As String = NewFolder()
-        Dim svg As String = Path.Combine(dir, "in.svg"), dxf As String = Path.Combine(dir, "out.dxf")
-        File.WriteAllText(svg, "<svg " & size & ">" & body & "</svg>")
-        Using New DemoBox
-            Assert.True(New cDXF2SVG().ConvertSVG2DXF(svg, dxf))
-        End Using
-        Dim l() As String = File.ReadAllLines(dxf), ents As New List(Of Dictionary(Of String, String))
-        For i As Integer = Array.IndexOf(l, "ENTITIES") + 1 To l.Length - 2 Step 2
-            If l(i).Trim() = "0" Then ents.Add(New Dictionary(Of String, String))
-            Dim v As Double
-            If Double.TryParse(l(i + 1), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) Then
-                ents.Last()(l(i).Trim()) = Math.Round(v, 2).ToString(Globalization.CultureInfo.InvariantCulture)
-            Else
-                ents.Last()(l(i).Trim()) = l(i + 1).Trim()
-            End If
+        Dim ents = Entities(ConvertSvg("<svg " & size & ">" & body & "</svg>"))
+        For Each e In ents
+            For Each k As String In e.Keys.ToArray()
+                Dim v As Double
+                If Double.TryParse(e(k), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, v) Then
+                    e(k) = Math.Round(v, 2).ToString(Globalization.CultureInfo.InvariantCulture)
+                End If
+            Next
         Next
         Return ents
     End Function

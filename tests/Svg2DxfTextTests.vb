@@ -3,31 +3,12 @@ Imports DXF2SVG
 Public Class Svg2DxfTextTests
     ''' <summary>Converts a 100 x 100 viewBox SVG holding body and returns the DXF text.</summary>
     Private Shared Function Convert(body As String) As String
-        Dim dir As String = NewFolder()
-        Dim svg As String = Path.Combine(dir, "in.svg")
-        Dim dxf As String = Path.Combine(dir, "out.dxf")
-        File.WriteAllText(svg, "<svg xmlns=""http://www.w3.org/2000/svg"" viewBox=""0 0 100 100"">" & body & "</svg>")
-        Using New DemoBox
-            Assert.True(New cDXF2SVG().ConvertSVG2DXF(svg, dxf))
-        End Using
-        Return File.ReadAllText(dxf)
+        Return ConvertSvg("<svg xmlns=""http://www.w3.org/2000/svg"" viewBox=""0 0 100 100"">" & body & "</svg>")
     End Function
 
     ''' <summary>The group codes and values of the TEXT entity whose text (code 1) is s.</summary>
     Private Shared Function Text(dxf As String, s As String) As Dictionary(Of String, String)
-        Dim l() As String = dxf.Split({vbCrLf}, StringSplitOptions.None)
-        For i As Integer = 0 To l.Length - 2
-            If l(i).Trim() = "0" AndAlso l(i + 1) = "TEXT" Then
-                Dim d As New Dictionary(Of String, String)
-                Dim j As Integer = i + 2
-                While l(j).Trim() <> "0"
-                    d(l(j).Trim()) = l(j + 1).Trim()
-                    j += 2
-                End While
-                If d("1") = s Then Return d
-            End If
-        Next
-        Throw New Xunit.Sdk.XunitException("no TEXT " & s & " in" & vbCrLf & dxf)
+        Return Entities(dxf).First(Function(e) e("0") = "TEXT" AndAlso e("1") = s)
     End Function
 
     Private Shared Sub AssertAt(t As Dictionary(Of String, String), x As Double, y As Double, h As Double, a As Double)

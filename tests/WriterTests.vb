@@ -3,13 +3,7 @@ Imports DXFWriter
 Public Class WriterTests
     ''' <summary>Saves the drawing (closing the demo box) and gives the file's group code/value pairs.</summary>
     Private Shared Function Save(dxf As cDXF, d As cDrawing, Optional ByRef boxes As Integer = 0) As List(Of KeyValuePair(Of Integer, String))
-        Dim f As String = Path.Combine(NewFolder(), "out.dxf")
-        dxf.InsertEntities(d)
-        Using box As New DemoBox
-            Assert.True(dxf.Save(f))
-            boxes = box.Closed
-        End Using
-        Dim lines() As String = File.ReadAllLines(f)
+        Dim lines() As String = SaveDxf(dxf, d, boxes).Split({vbCrLf}, StringSplitOptions.None)
         Dim pairs As New List(Of KeyValuePair(Of Integer, String))
         For i As Integer = 0 To lines.Length - 2 Step 2
             pairs.Add(New KeyValuePair(Of Integer, String)(CInt(lines(i).Trim()), lines(i + 1)))
