@@ -24,7 +24,6 @@ Partial Friend Class cSVGImport
         Dim k As Integer
         Dim Ciclesector As Integer
         Dim h() As Integer
-        Dim fClose As Integer
 
         Dim ArX() As Double
         Dim ArY() As Double
@@ -34,7 +33,6 @@ Partial Friend Class cSVGImport
         Dim sCmd As String, np As Integer, ox, oy As Double
 
         Dim ln As Integer
-        Dim dblLineWidth As Double = 100
         ' Slot 0 of h stays unused, and shape handles start at index 1. An empty path returns
         ' Nothing.
         ReDim h(0)

@@ -9,10 +9,9 @@ Partial Friend Class cSVGImport
 		Dim i As Integer
 		Dim j As Integer
 		Dim lPoints As Integer
-		Dim sPoint() As String
 		On Error GoTo ErrGetPoints
 		If Len(sPoints) = 0 Then GetPoints = 0 : Exit Function
-		vPoints = Nothing : sPoint = Nothing
+		vPoints = Nothing
 		Replacement(sPoints, vbCrLf, " ")
 		Replacement(sPoints, vbCr, " ")
 		Replacement(sPoints, vbLf, " ")
