@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports DXF2SVG
 
-''' <summary>Issue 7: DXF to SVG faults on good input, one test per item.</summary>
+''' <summary>Issues 7 and 13: DXF to SVG faults on good input, one test per item.</summary>
 Public Class Dxf2SvgFaultTests
     Private Shared Function Convert(ParamArray lines() As String) As String
         Return ConvertWith(New cDXF2SVG(), lines)
@@ -121,5 +121,41 @@ Public Class Dxf2SvgFaultTests
         Assert.NotEqual(ViewBox(first), ViewBox(second))
         Assert.Equal(ViewBox(fresh), ViewBox(second))
         Assert.Single(Lines(second))
+    End Sub
+
+    ''' <summary>A BLOCKS section with one block of base point 0,0.</summary>
+    Private Shared Function Block(name As String, ParamArray ents() As String) As String()
+        Return {"0", "SECTION", "2", "BLOCKS", "0", "BLOCK", "8", "0", "2", name, "70", "0", "10", "0", "20", "0"}.
+            Concat(ents).Concat({"0", "ENDBLK", "0", "ENDSEC"}).ToArray()
+    End Function
+
+    ''' <summary>An SVG point read back into drawing coordinates (the SVG's y runs down), rounded.</summary>
+    Private Shared Function DrawingPoint(svg As String, x As Double, y As Double) As String
+        Dim vb() As Double = ViewBox(svg).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) Val(s)).ToArray()
+        Return Math.Round(x, 6) & " " & Math.Round(vb(1) + vb(1) + vb(3) - y, 6)
+    End Function
+
+    ''' <summary>Issue 13, item 1: an INSERT scales the block about its base point before it rotates it.</summary>
+    <Fact>
+    Public Sub Insert_ScalesBeforeItRotates()
+        Dim t As String = Convert(Block("B1", LineAt("0", "0", "2", "0").Concat({"0", "CIRCLE", "8", "0", "10", "1", "20", "1", "40", "0.5"}).ToArray()).
+            Concat(Ents("0", "INSERT", "8", "0", "2", "B1", "10", "10", "20", "10", "41", "2", "42", "1", "50", "90")).ToArray())
+        Dim l() As Double = Lines(t).Single().Split(" "c).Select(Function(s) Val(s)).ToArray()
+        Assert.Equal({"10 10", "10 14"}, {DrawingPoint(t, l(0), l(1)), DrawingPoint(t, l(2), l(3))})
+        Dim c As Match = Regex.Match(t, "<circle cx=""([^""]*)"" cy=""([^""]*)""")
+        Assert.Equal("9 12", DrawingPoint(t, Val(c.Groups(1).Value), Val(c.Groups(2).Value)))
+    End Sub
+
+    ''' <summary>Issue 13, item 2: a mirrored ARC keeps its own quarter of the circle, from (10,1) to (9,0).</summary>
+    <Fact>
+    Public Sub MirroredArc_KeepsItsPartOfTheCircle()
+        Dim t As String = Convert(Block("C", "0", "ARC", "8", "0", "10", "0", "20", "0", "40", "1", "50", "0", "51", "90").
+            Concat(Ents("0", "INSERT", "8", "0", "2", "C", "10", "10", "20", "0", "41", "-1", "42", "1")).ToArray())
+        Dim n() As Double = Regex.Matches(Regex.Match(t, "points=""([^""]*)""").Groups(1).Value, "-?[\d.]+").
+            Cast(Of Match)().Select(Function(m) Val(m.Value)).ToArray()
+        Dim pts() As String = Enumerable.Range(0, n.Length \ 2).Select(Function(k) DrawingPoint(t, n(2 * k), n(2 * k + 1))).ToArray()
+        Assert.Equal("10 1", pts.First())
+        Assert.Equal("9 0", pts.Last())
+        Assert.All(pts, Sub(p) Assert.True(Val(p.Split(" "c)(0)) <= 10 AndAlso Val(p.Split(" "c)(1)) >= 0, p))
     End Sub
 End Class

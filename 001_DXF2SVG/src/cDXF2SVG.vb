@@ -271,7 +271,11 @@ Public Class cDXF2SVG
                 oMath.Transform2xy(x, y, mMat2D)
                 r = Elem(i).TextHeight
                 r = oMath.TransformR(r, mMat2D)
-                oSVG.AddArc(x, y, r, oMath.TransformAngle(Elem(i).Angle, mMat2D), oMath.TransformAngle(Elem(i).EndAngle, mMat2D), Color, 0, "", "")
+                Dim StartAngle As Double = oMath.TransformAngle(Elem(i).Angle, mMat2D)
+                Dim EndAngle As Double = oMath.TransformAngle(Elem(i).EndAngle, mMat2D)
+                ' A matrix that mirrors turns the counterclockwise arc clockwise: swap its ends.
+                If mMat2D(1, 1) * mMat2D(2, 2) - mMat2D(1, 2) * mMat2D(2, 1) < 0 Then Swap(StartAngle, EndAngle)
+                oSVG.AddArc(x, y, r, StartAngle, EndAngle, Color, 0, "", "")
             ElseIf Tipo = 7 Then
                 ' esegue il BLOCK
                 If Len(Elem(i).TextAttrib) <> 0 AndAlso Not InsertPath.Contains(Elem(i).TextAttrib) Then
@@ -300,8 +304,8 @@ Public Class cDXF2SVG
                         x = Elem(i).Vert(2).x
                         y = Elem(i).Vert(2).y
                     End If
-                    ' The steps are composed in this order: rotation about the block base point,
-                    ' then scale about it, then the move from the base point to the insertion
+                    ' The steps are composed in this order: scale about the block base point,
+                    ' then rotation about it, then the move from the base point to the insertion
                     ' point, and finally the combination with the current matrix. Changing the
                     ' order changes where the block contents land.
                     ix = 0
@@ -324,18 +328,18 @@ Public Class cDXF2SVG
                     GetBlockInsertionPoint(s, oldx, oldy)
                     ReDim mMoveTMP(3, 3)
                     Call oMath.MATidn(mMoveTMP)
+                    If scx <> 1 Or scy <> 1 Then
+                        ReDim mRot2d(3, 3)
+                        oMath.Scale2dMat(scx, scy, oldx, oldy, ix, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        ' aggiunge alla trasf solo se MD <> MS
+                        oMath.MATputRes(mMoveTMP, ix)
+                    End If
                     ' Blocks whose names start with * are never rotated here.
                     If r <> 0 And Not BlockOK Then
                         ' ruota il DXF intorno all'inserimento del BLOCK
                         ReDim mRot2d(3, 3)
                         oMath.Rot2dMat(r, oldx, oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
-                        ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
-                    End If
-                    If scx <> 1 Or scy <> 1 Then
-                        ReDim mRot2d(3, 3)
-                        oMath.Scale2dMat(scx, scy, oldx, oldy, ix, mRot2d)
                         oMath.MATmul(mMoveTMP, mRot2d, ix)
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
@@ -558,17 +562,17 @@ nextElem:
                     GetBlockInsertionPoint(s, oldx, oldy)
                     ReDim mMoveTMP(3, 3)
                     Call oMath.MATidn(mMoveTMP)
-                    If r <> 0 And Not BlockOK Then
-                        ' ruota il DXF intorno all'inserimento del BLOCK
+                    If scx <> 1 Or scy <> 1 Then
                         ReDim mRot2d(3, 3)
-                        oMath.Rot2dMat(r, oldx, oldy, ix, mRot2d)
+                        oMath.Scale2dMat(scx, scy, oldx, oldy, ix, mRot2d)
                         oMath.MATmul(mMoveTMP, mRot2d, ix)
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
                     End If
-                    If scx <> 1 Or scy <> 1 Then
+                    If r <> 0 And Not BlockOK Then
+                        ' ruota il DXF intorno all'inserimento del BLOCK
                         ReDim mRot2d(3, 3)
-                        oMath.Scale2dMat(scx, scy, oldx, oldy, ix, mRot2d)
+                        oMath.Rot2dMat(r, oldx, oldy, ix, mRot2d)
                         oMath.MATmul(mMoveTMP, mRot2d, ix)
                         ' aggiunge alla trasf solo se MD <> MS
                         oMath.MATputRes(mMoveTMP, ix)
