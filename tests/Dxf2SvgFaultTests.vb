@@ -21,6 +21,10 @@ Public Class Dxf2SvgFaultTests
         Return Regex.Match(svg, "viewBox=""([^""]*)""").Groups(1).Value
     End Function
 
+    Private Shared Function ViewBoxNumbers(svg As String) As Double()
+        Return ViewBox(svg).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) Val(s)).ToArray()
+    End Function
+
     Private Shared Function Ents(ParamArray lines() As String) As String()
         Return {"0", "SECTION", "2", "ENTITIES"}.Concat(lines).Concat({"0", "ENDSEC", "0", "EOF"}).ToArray()
     End Function
@@ -94,7 +98,7 @@ Public Class Dxf2SvgFaultTests
                 "0", "ATTRIB", "8", "0", "10", "1", "20", "1", "40", "1", "1", "V", "2", "TAG", "70", "0", "0", "SEQEND"}.
                 Concat(LineAt("0", "2", "2", "2")).ToArray())).ToArray())
         Assert.Equal(2, Lines(t).Length)
-        Dim vb() As Double = ViewBox(t).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) Val(s)).ToArray()
+        Dim vb() As Double = ViewBoxNumbers(t)
         Assert.True(vb(2) > 0 AndAlso vb(3) > 0, ViewBox(t))
     End Sub
 
@@ -110,9 +114,7 @@ Public Class Dxf2SvgFaultTests
 
     <Fact>
     Public Sub Item8_SecondConversionStartsAfresh()
-        Dim big() As String = {"0", "SECTION", "2", "BLOCKS", "0", "BLOCK", "8", "0", "2", "B1", "70", "0", "10", "0", "20", "0"}.
-            Concat(LineAt("0", "0", "50", "0")).Concat({"0", "ENDBLK", "0", "ENDSEC"}).
-            Concat(Ents(LineAt("0", "0", "100", "100"))).ToArray()
+        Dim big() As String = Block("B1", LineAt("0", "0", "50", "0")).Concat(Ents(LineAt("0", "0", "100", "100"))).ToArray()
         Dim small() As String = Ents(LineAt("0", "0", "1", "1").Concat({"0", "INSERT", "8", "0", "2", "B1", "10", "0", "20", "0"}).ToArray())
         Dim c As New cDXF2SVG()
         Dim first As String = ConvertWith(c, big)
@@ -131,7 +133,7 @@ Public Class Dxf2SvgFaultTests
 
     ''' <summary>An SVG point read back into drawing coordinates (the SVG's y runs down), rounded.</summary>
     Private Shared Function DrawingPoint(svg As String, x As Double, y As Double) As String
-        Dim vb() As Double = ViewBox(svg).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) Val(s)).ToArray()
+        Dim vb() As Double = ViewBoxNumbers(svg)
         Return Math.Round(x, 6) & " " & Math.Round(vb(1) + vb(1) + vb(3) - y, 6)
     End Function
 
