@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports DXF2SVG
 
-''' <summary>Issues 7 and 13: DXF to SVG faults on good input, one test per item.</summary>
+''' <summary>Issues 7, 13 and 17: DXF to SVG faults on good input, one test per item.</summary>
 Public Class Dxf2SvgFaultTests
     Private Shared Function Convert(ParamArray lines() As String) As String
         Return ConvertWith(New cDXF2SVG(), lines)
@@ -33,12 +33,14 @@ Public Class Dxf2SvgFaultTests
         Return {"0", "LINE", "8", "0", "62", col, "10", x1, "20", y1, "11", x2, "21", y2}
     End Function
 
+    ''' <summary>Issue 7, item 1; issue 17, find 10: colour 7, pure white, is written white.</summary>
     <Fact>
-    Public Sub Item1_ColoursWrappedTo16BitsAreRight()
+    Public Sub Item1_ColoursWrappedTo16BitsAndWhiteAreRight()
         Dim t As String = Convert(Ents(LineAt("0", "0", "1", "0", "2").Concat(LineAt("0", "1", "1", "1", "3")).
-            Concat(LineAt("0", "2", "1", "2", "40")).ToArray()))
+            Concat(LineAt("0", "2", "1", "2", "40")).Concat(LineAt("0", "3", "1", "3", "7")).ToArray()))
         Assert.Contains("stroke:yellow;", t)
         Assert.Contains("stroke:lime;", t)
+        Assert.Contains("stroke:white;", t)
         Assert.Matches("stroke:rgb\( *255, *191, *0\);", t)
         Assert.DoesNotContain("stroke:none", t)
     End Sub
@@ -137,6 +139,16 @@ Public Class Dxf2SvgFaultTests
         Return Math.Round(x, 6) & " " & Math.Round(vb(1) + vb(1) + vb(3) - y, 6)
     End Function
 
+    ''' <summary>Issue 17, find 2: an SVG arc across 0° gets as many points as an arc of the same sweep elsewhere.</summary>
+    <Fact>
+    Public Sub ArcAcrossZeroDegrees_KeepsItsPoints()
+        Dim counts() As Integer = {"M 59.848 48.264 A 10 10 0 0 1 59.848 51.736", "M 51.736 59.848 A 10 10 0 0 1 48.264 59.848"}.
+            Select(Function(d) Entities(ConvertSvg("<svg xmlns=""http://www.w3.org/2000/svg"" width=""100"" height=""100"" viewBox=""0 0 100 100"">" &
+                "<path fill=""none"" stroke=""black"" d=""" & d & """/></svg>")).Where(Function(e) e("0") = "VERTEX").Count()).ToArray()
+        ' Rounding in the angle loop may leave one point more or less.
+        Assert.InRange(counts(0), counts(1) - 1, counts(1) + 1)
+    End Sub
+
     ''' <summary>Issue 13, item 1: an INSERT scales the block about its base point before it rotates it.</summary>
     <Fact>
     Public Sub Insert_ScalesBeforeItRotates()
@@ -153,7 +165,7 @@ Public Class Dxf2SvgFaultTests
     Public Sub MirroredArc_KeepsItsPartOfTheCircle()
         Dim t As String = Convert(Block("C", "0", "ARC", "8", "0", "10", "0", "20", "0", "40", "1", "50", "0", "51", "90").
             Concat(Ents("0", "INSERT", "8", "0", "2", "C", "10", "10", "20", "0", "41", "-1", "42", "1")).ToArray())
-        Dim n() As Double = Regex.Matches(Regex.Match(t, "points=""([^""]*)""").Groups(1).Value, "-?[\d.]+").
+        Dim n() As Double = Regex.Matches(Regex.Match(t, "points=""([^""]*)""").Groups(1).Value, "-?[\d.]+(E[-+]?\d+)?").
             Cast(Of Match)().Select(Function(m) Val(m.Value)).ToArray()
         Dim pts() As String = Enumerable.Range(0, n.Length \ 2).Select(Function(k) DrawingPoint(t, n(2 * k), n(2 * k + 1))).ToArray()
         Assert.Equal("10 1", pts.First())

@@ -34,6 +34,10 @@ Public Class Dxf2SvgTests
         Assert.False(c.ConvertDXF2SVG("", svg, 10, 10))
         Assert.False(c.ConvertDXF2SVG(dxf, svg, 0, 10))
         Assert.False(File.Exists(svg))
+        ' Issue 17, find 28: an SVG in a folder that does not exist.
+        Using New DemoBox
+            Assert.False(c.ConvertDXF2SVG(dxf, Path.Combine(dir, "missing", "out.svg"), 10, 10))
+        End Using
         Assert.False(c.ConvertSVG2DXF(Path.Combine(dir, "missing.svg"), Path.Combine(dir, "out.dxf")))
         Assert.False(c.ConvertSVG2DXF(dxf, ""))
     End Sub

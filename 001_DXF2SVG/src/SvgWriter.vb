@@ -92,8 +92,8 @@ Friend Class SvgWriter
     End Sub
     ''' <summary>
     ''' OpenSVG: Opens sSVGFile for output and writes the XML declaration, the DOCTYPE and the
-    ''' opening svg tag. Returns False without opening anything when the path is empty or either
-    ''' size is zero. The drawing methods write nothing and return False while no file is open.
+    ''' opening svg tag. Returns False without opening anything when the path is empty, either size
+    ''' is zero or the file cannot be created. The drawing methods write nothing and return False while no file is open.
     ''' </summary>
     Public Function OpenSVG(ByRef sSVGFile As String, ByRef WidthCm As Double, ByRef HeightCm As Double, ByVal ViewBoxXmin As Double, _
     ByVal ViewBoxYmin As Double, ByVal ViewBoxXmax As Double, ByVal ViewBoxYmax As Double, ByRef sID As String, ByRef sEntities As String, ByRef sUnit As String, ByRef fPanControls As Boolean) As Boolean
@@ -144,7 +144,7 @@ Friend Class SvgWriter
         '** -> m_Unit
         If sUnit <> "" Then
             m_Unit = LCase(Trim(sUnit))
-            If InStr("em/ex/px/pt/pc/cm/mm/in/", m_Unit & "/") <> 0 Then
+            If InStr("/em/ex/px/pt/pc/cm/mm/in/", "/" & m_Unit & "/") = 0 Then
                 m_Unit = "cm"
             End If
         Else
@@ -155,7 +155,10 @@ Friend Class SvgWriter
         m_Fr = FreeFile()
         ' FreeFile gives a channel number above zero. m_Fr being non-zero is the open-file flag
         ' that every writer method checks. OpenMode.Output replaces an existing file.
+        ' A path that cannot be created goes to Fehler, which sets m_Fr back to 0.
+        On Error GoTo Fehler
         FileOpen(m_Fr, sSVGFile, OpenMode.Output)
+        On Error GoTo ErrOpenSVG
 
         '** Kopfzeile und Entities
         Dim sVerion As String = "<?xml version='1.0' encoding='UTF-8' standalone='no'?>"
@@ -198,6 +201,7 @@ Friend Class SvgWriter
         OpenSVG = True
 
 Fehler:
+        If Not OpenSVG Then m_Fr = 0
         Exit Function
 ' Resume Next continues after any failing statement, so a failure in one step does not stop the
 ' remaining header lines from being attempted.
@@ -1291,7 +1295,7 @@ Fehler:
             Case RGB(64, 224, 208) : sSVGColor = "turquoise"
             Case RGB(238, 130, 238) : sSVGColor = "violet"
             Case RGB(245, 222, 179) : sSVGColor = "wheat"
-            Case RGB(255, 255, 255) : sSVGColor = "black"
+            Case RGB(255, 255, 255) : sSVGColor = "white"
             Case RGB(245, 245, 245) : sSVGColor = "whitesmoke"
             Case RGB(255, 255, 0) : sSVGColor = "yellow"
             Case RGB(154, 205, 50) : sSVGColor = "yellowgreen"

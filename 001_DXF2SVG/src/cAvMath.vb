@@ -1907,7 +1907,7 @@ L0:
             VerticesBorder = False
             Exit Function
         End If
-        FindVertexMinMaxArr(xV, yV, Minx, Miny, Maxx, Maxy)
+        VerticesBorder = FindVertexMinMaxArr(xV, yV, Minx, Miny, Maxx, Maxy)
     End Function
     Public Function VerticesCenter(ByRef xV() As Double, ByRef yV() As Double, ByRef Xc As Double, ByRef Yc As Double) As Boolean
         On Error GoTo L0
@@ -2135,16 +2135,6 @@ L0:
             Swap(Starty, Endy)
             Swap(theta1, theta2)
         End If
-        Dim Ar As Double
-        If fClosed Then
-            ' The step theta is sweep / (points - 1) when closed and sweep / points when open.
-            ' Example: a 90° sweep with 10 points closed gives Ar = 360 / 90 * 9 = 36, so the step
-            ' is 10°.
-            Ar = 360.0# / (theta2 - theta1) * (AuxPoints - 1)
-        Else
-            Ar = 360.0# / (theta2 - theta1) * AuxPoints
-        End If
-        theta = 360.0# / Ar
         ' A guide angle outside theta1..theta2 means the arc runs the other way round. The ends
         ' trade places and the end angle gains 360, which keeps the loop ascending.
         If tta2 > theta2 Or tta2 < theta1 Then
@@ -2158,6 +2148,16 @@ L0:
                 swrafl = 1
             End If
         End If
+        Dim Ar As Double
+        If fClosed Then
+            ' The step theta is sweep / (points - 1) when closed and sweep / points when open.
+            ' Example: a 90° sweep with 10 points closed gives Ar = 360 / 90 * 9 = 36, so the step
+            ' is 10°.
+            Ar = 360.0# / (theta2 - theta1) * (AuxPoints - 1)
+        Else
+            Ar = 360.0# / (theta2 - theta1) * AuxPoints
+        End If
+        theta = 360.0# / Ar
         zc1 = zc
         zc2 = zc
         M1 = 0
@@ -2252,7 +2252,7 @@ L2:
     ''' their input to three sides and continue at L0. The result is a closed 4-point list with d1
     ''' along the x axis from the origin.
     ''' </summary>
-    Private Sub SolveAnyTriangle(ByRef Trig As Double, ByRef d1 As Double, ByRef D2 As Double, ByRef d3 As Double, ByRef xV() As Double, ByRef yV() As Double, ByRef zV() As Double, ByRef problem As Short)
+    Private Sub SolveAnyTriangle(ByRef Trig As Double, ByVal d1 As Double, ByVal D2 As Double, ByVal d3 As Double, ByRef xV() As Double, ByRef yV() As Double, ByRef zV() As Double, ByRef problem As Short)
         Dim th1 As Double
         ReDim xV(4), yV(4), zV(4)
         problem = 0
@@ -2626,7 +2626,7 @@ kl66:
         j = UboundSngX(x1)
         If j = 0 Then Exit Function
         GetArrayLinesBorder = True
-        If j <= 1 Then Exit Function
+        If j < 1 Then Exit Function
         ' find maximum-minimums from every single vertex
         For i = 1 To j
             If i = 1 Then

@@ -1530,10 +1530,11 @@ nextline:
             Dim mMat2D(3, 3) As Double
             Call oMath.MATidn(mMat2D)
             Call CalcBorders(memDXF, mMat2D)
-            Minx = Minx - IndentXFactor * (Maxx - Minx)
-            Maxx = Maxx + IndentXFactor * (Maxx - Minx)
-            Miny = Miny - IndentYFactor * (Maxy - Miny)
-            Maxy = Maxy + IndentYFactor * (Maxy - Miny)
+            Dim dx As Double = IndentXFactor * (Maxx - Minx), dy As Double = IndentYFactor * (Maxy - Miny)
+            Minx = Minx - dx
+            Maxx = Maxx + dx
+            Miny = Miny - dy
+            Maxy = Maxy + dy
             fLim = True
         End If
         ConvertDXF2SVG = ExportToSVG(sSVGFile, WidthCm, HeightCm)
