@@ -77,4 +77,21 @@ Public Class Svg2DxfShapeTests
         Dim e = Convert("<style>.b{stroke:blue}</style><line class=""b"" x1=""0"" y1=""0"" x2=""10"" y2=""0""/>")
         Assert.Equal("5", e.Single(Function(x) x("0") = "LINE")("62"))
     End Sub
+
+    <Fact>
+    Public Sub MalformedSvgGivesFalse()
+        Dim dir As String = NewFolder()
+        File.WriteAllText(Path.Combine(dir, "in.svg"), "<svg><line x1=""0""</svg>")
+        Using New DemoBox
+            Assert.False(New cDXF2SVG().ConvertSVG2DXF(Path.Combine(dir, "in.svg"), Path.Combine(dir, "out.dxf")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DoctypeWithEntityDeclarationsIsRead()
+        Dim e = Entities(ConvertSvg("<?xml version=""1.0""?>" & vbLf & "<!DOCTYPE svg PUBLIC ""-//W3C//DTD SVG 1.1//EN"" " &
+            """http://www.w3.org/Graphics/SVG/1.1/DTD/svg11.dtd"" [" & vbLf & "<!ENTITY ns_svg ""http://www.w3.org/2000/svg"">" & vbLf & "]>" & vbLf &
+            "<svg xmlns=""&ns_svg;"" width=""100"" height=""100"" viewBox=""0 0 100 100""><line x1=""0"" y1=""0"" x2=""10"" y2=""0""/></svg>"))
+        Assert.Single(e, Function(x) x("0") = "LINE")
+    End Sub
 End Class

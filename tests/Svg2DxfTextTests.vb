@@ -53,4 +53,10 @@ Public Class Svg2DxfTextTests
         Dim d As String = Convert("<text x=""1"" y=""2"" font-size=""12pt"">Pt</text>")
         Assert.InRange(Val(Text(d, "Pt")("40")), 1.5, 3.5)
     End Sub
+
+    <Fact>
+    Public Sub FontOfOneTextIsNotCarriedToTheNext()
+        Dim d As String = Convert("<text x=""1"" y=""2"" font-family=""" & Drawing.FontFamily.Families(0).Name & """>Named</text><text x=""1"" y=""9"">Plain</text>")
+        Assert.Equal("FONT1", Text(d, "Plain")("7"))
+    End Sub
 End Class

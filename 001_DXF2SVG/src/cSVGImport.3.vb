@@ -132,7 +132,8 @@ Partial Friend Class cSVGImport
         Dim dOffsetX, dOffsetY As Double
         Dim sTokens() As String
         ' On any error the message goes to the console and the next statement runs, so the
-        ' function still reaches True after a failed step.
+        ' function still reaches True after a failed step. Only a file that does not load as XML
+        ' gives False.
         On Error GoTo ErrorHandler
         Dim sWidth As String
         Dim dMatrix(3, 3) As Double
@@ -141,14 +142,20 @@ Partial Friend Class cSVGImport
         lMaxPatterns = modSVG.ScanSVGforDefPatterns(sSVGFile, sDefsIds, sPatterns)
         m_xmlDoc = New Xml.XmlDocument
         m_SvgPath = sTrimFPath(sSVGFile)
+        Dim sGivenFile As String = sSVGFile
         modSVG.pRemoveDoctype(sSVGFile)
         m_xmlDoc.Load(sSVGFile)
+        ' pRemoveDoctype may have pointed sSVGFile at a temporary copy, no longer needed now.
+        If sSVGFile <> sGivenFile Then ModGen.DeleteFile(sSVGFile)
+        If m_xmlDoc.DocumentElement Is Nothing Then Exit Function
         m_DefUnit = "px"
         m_WidthCM = SVGValX(m_xmlDoc.DocumentElement.GetAttribute("width"))
         m_HeightCM = SVGValY(m_xmlDoc.DocumentElement.GetAttribute("height"))
         sWidth = Trim(m_xmlDoc.DocumentElement.GetAttribute("width"))
         If IsNumeric(sWidth) Then
             m_InitUnit = m_DefUnit
+        ElseIf VB.Right(sWidth, 1) = "%" Then
+            m_InitUnit = "%"
         Else
             ' Takes the last two characters as the unit, so "210mm" gives "mm".
             m_InitUnit = VB.Right(sWidth, 2)

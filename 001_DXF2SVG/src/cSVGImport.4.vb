@@ -696,6 +696,9 @@ ErrHndl:
                 StrokeRGB = OrigStrokeRGB
                 StrokeWidth = OrigStrokeWidth
                 FontSize = OrigFontSize
+                ' Font and pattern settings hold for their own element only.
+                bBold = False : bItalic = False : bUnderline = False : bStrikeOut = False
+                iFontNom = 0 : lPattern = 0
                 If bSblock Then
                     GS_Lab_Trans(lColCnt, iCol, mat2d)
                     mat2d = CType(Support.CopyArray(dMatrix), Double(,))

@@ -116,7 +116,7 @@ Partial Friend Class cSVGImport
 
       If ArcSegmentsLength <> 0 Then
         Dim dLen As Double
-        dLen = 2 * 3.14192654 * Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
+        dLen = 2 * PI * Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
         iSectors = CInt(Int(dLen / ArcSegmentsLength))
         If iSectors < c_MinCircleSectors Then iSectors = c_MinCircleSectors
         If iSectors > c_MaxCircleSectors Then iSectors = c_MaxCircleSectors
@@ -133,7 +133,7 @@ Partial Friend Class cSVGImport
 
         If ArcSegmentsLength <> 0 Then
           Dim dLen As Double
-          dLen = 2 * 3.14192654 * Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
+          dLen = 2 * PI * Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
           iSectors = CInt(Int(dLen / ArcSegmentsLength))
           If iSectors < c_MinCircleSectors Then iSectors = c_MinCircleSectors
           If iSectors > c_MaxCircleSectors Then iSectors = c_MaxCircleSectors
@@ -313,10 +313,11 @@ L0:
     AVXDistX = Sign(X) * (ToAvaxX(X) - ToAvaxX(0))
   End Function
   Private Function AVXDistY(ByRef Y As Double) As Double
+    ' Like AVXDistX, the absolute value of Y under either origin.
     If OriginTopLeft = False Then
-      AVXDistY = Sign(Y) * (ToAvaxY(Y) - ToAvaxY(0))
-    Else
       AVXDistY = Sign(Y) * (ToAvaxY(0) - ToAvaxY(Y))
+    Else
+      AVXDistY = Sign(Y) * (ToAvaxY(Y) - ToAvaxY(0))
     End If
   End Function
 
@@ -404,7 +405,8 @@ L0:
     Dim Fonts(2) As String
     Dim xMin, yMin, zMin As Double
     Dim iResult() As String
-    Call ImportSVGFile(sSVGFile, xMin, yMin, zMin, iResult)
+    ' An SVG that does not load gives False, and no DXF is written.
+    If Not ImportSVGFile(sSVGFile, xMin, yMin, zMin, iResult) Then Return False
 
     ' The importer's font table (fonts the SVG names are numbered from 9 up) becomes the STYLE
     ' table written at Save, so each FONTn a TEXT names stands in it. Slots 1 and 2 are Arial and
@@ -456,6 +458,9 @@ L0:
     oMath1.Transform2xy(X, Y, mat2d)
 
     oText.Text = sText
+    oText.x = X
+    oText.y = Y
+    oText.z = Z
     oText.Height = pHeight
     oText.Angle = 0
     oText.FontIndex = iFontNumber

@@ -47,9 +47,9 @@ Module modSVG
             y = Val(xmlnode.GetAttribute("y"))
             pWidth = Val(xmlnode.GetAttribute("width"))
             pHeight = Val(xmlnode.GetAttribute("height"))
-            ' Only the first child of the pattern is returned.
+            ' Only the first child of the pattern is returned; a pattern without children gives "".
             Dim patternNode As XmlNode = xmlnode.ChildNodes(0)
-            sSvgPat = patternNode.OuterXml.ToString
+            If patternNode Is Nothing Then sSvgPat = "" Else sSvgPat = patternNode.OuterXml.ToString
             Return True
         Else
             Return False
@@ -67,11 +67,13 @@ ErrExit:
         DocXML.XmlResolver = Nothing
         If sSVGFile = vbNullString Then Return 0
 
-        ' May point sSVGFile at a temporary copy without the DOCTYPE. The file passed in is not
-        ' changed.
+        ' May point sSVGFile at a temporary copy without the DOCTYPE, deleted once loaded. The file
+        ' passed in is not changed.
+        Dim sGivenFile As String = sSVGFile
         pRemoveDoctype(sSVGFile)
 
         DocXML.Load(sSVGFile)
+        If sSVGFile <> sGivenFile Then DeleteFile(sSVGFile)
         Dim svgList As XmlNodeList = DocXML.GetElementsByTagName("svg")
         If svgList.Count > 0 Then
             Dim xmlnode As XmlElement = CType(svgList(0), XmlElement)
@@ -111,11 +113,15 @@ ErrExit:
             rStream = File.OpenText(sFile)
             sTmp = rStream.ReadToEnd ' converts the file contents into a single long string
 
-            ' Only the first DOCTYPE is removed, up to the first ">" after it.
+            ' Only the first DOCTYPE is removed, up to the first ">" after it. Of one with an
+            ' internal subset ("[" before that ">"), only the external identifier before the subset
+            ' goes, so the entities it declares still resolve.
             Dim indexPos As Integer = sTmp.IndexOf("<!DOCTYPE") ' find the doctype tag
             If indexPos = -1 Then Return ' end of function if there is no doctype found
             Dim indexEnd As Integer = sTmp.IndexOf(">", indexPos) ' find the closing bracket of the doctype tag
+            Dim indexSubset As Integer = sTmp.IndexOf("[", indexPos)
             sOut = sTmp.Substring(0, indexPos) ' takes out everything before the "<!DOCTYPE"
+            If indexSubset <> -1 And indexSubset < indexEnd Then sOut += "<!DOCTYPE svg " : indexEnd = indexSubset - 1
             sOut += sTmp.Substring(indexEnd + 1) ' adds back in everything after the closing bracket
 
             ' The copy keeps the reader's encoding, and the caller's path is replaced with it.
@@ -137,13 +143,14 @@ ErrExit:
     End Sub
 
     Public Function StringFromXML(ByVal sString As String) As String
-        Replacement(sString, "&amp;", "&")
+        ' "&amp;" must go last, or "&amp;lt;" would become "&lt;" and then "<".
         Replacement(sString, "&gt;", ">")
         Replacement(sString, "&lt;", "<")
         Replacement(sString, "&apos;", "'")
 
         Replacement(sString, "&euro;", "€")
         Replacement(sString, "&quot;", ControlChars.Quote)
+        Replacement(sString, "&amp;", "&")
 
         Return sString
     End Function
