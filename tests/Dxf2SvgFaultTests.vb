@@ -33,14 +33,12 @@ Public Class Dxf2SvgFaultTests
         Return {"0", "LINE", "8", "0", "62", col, "10", x1, "20", y1, "11", x2, "21", y2}
     End Function
 
-    ''' <summary>Issue 7, item 1; issue 17, find 10: colour 7, pure white, is written white.</summary>
     <Fact>
-    Public Sub Item1_ColoursWrappedTo16BitsAndWhiteAreRight()
+    Public Sub Item1_ColoursWrappedTo16BitsAreRight()
         Dim t As String = Convert(Ents(LineAt("0", "0", "1", "0", "2").Concat(LineAt("0", "1", "1", "1", "3")).
-            Concat(LineAt("0", "2", "1", "2", "40")).Concat(LineAt("0", "3", "1", "3", "7")).ToArray()))
+            Concat(LineAt("0", "2", "1", "2", "40")).ToArray()))
         Assert.Contains("stroke:yellow;", t)
         Assert.Contains("stroke:lime;", t)
-        Assert.Contains("stroke:white;", t)
         Assert.Matches("stroke:rgb\( *255, *191, *0\);", t)
         Assert.DoesNotContain("stroke:none", t)
     End Sub

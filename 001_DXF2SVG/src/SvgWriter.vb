@@ -1295,7 +1295,7 @@ Fehler:
             Case RGB(64, 224, 208) : sSVGColor = "turquoise"
             Case RGB(238, 130, 238) : sSVGColor = "violet"
             Case RGB(245, 222, 179) : sSVGColor = "wheat"
-            Case RGB(255, 255, 255) : sSVGColor = "white"
+            Case RGB(255, 255, 255) : sSVGColor = "black"
             Case RGB(245, 245, 245) : sSVGColor = "whitesmoke"
             Case RGB(255, 255, 0) : sSVGColor = "yellow"
             Case RGB(154, 205, 50) : sSVGColor = "yellowgreen"
