@@ -99,4 +99,56 @@ Public Class WriterTests
         Assert.Equal(1, boxes)
         Assert.Contains(pairs, Function(p) p.Key = 1 AndAlso p.Value = "DEMO MODE")
     End Sub
+
+    ''' <summary>Saves d through a new cDXF and gives its $EXTMAX x, y and z.</summary>
+    Private Shared Function ExtMax(d As cDrawing) As Double()
+        Dim pairs = Save(New cDXF, d)
+        Return {After(pairs, "$EXTMAX", 10), After(pairs, "$EXTMAX", 20), After(pairs, "$EXTMAX", 30)}
+    End Function
+
+    <Fact>
+    Public Sub AFirstShapeOffTheOriginSeedsTheMaximumExtents()
+        ' One shape per drawing at x, y < 0 (z > 0 where z is not widened): the maximum is its own, not 0.
+        Dim d(9) As cDrawing
+        For i As Integer = 0 To 9 : d(i) = New cDrawing : Next
+        d(0).InsertPoint(New cPoint With {.x = -5, .y = -6, .z = -7})
+        d(1).InsertCircle(New cCircle With {.x = -5, .y = -6, .z = -7, .r = 1})
+        d(2).InsertText(New cText With {.Text = "T", .x = -5, .y = -6, .z = -7, .Height = 1})
+        d(3).InsertArc(New cArc With {.x = -5, .y = -6, .z = -7, .R = 1, .EndAngle = 90})
+        d(4).InsertRegularPolygon(New cRegularPolygon With {.x = -5, .y = -6, .z = 7, .R = 1, .Apexes = 6})
+        d(5).InsertEllipse(New cEllipse With {.x = -5, .y = -6, .z = 7, .aR = 1, .bR = 1})
+        d(6).InsertRectangle(New cRectangle With {.x = -5, .y = -6, .z = 7, .Width = 1, .Height = 1})
+        Dim h As New cLinearHatch
+        h.InsertVertex(-9, -9, 0) : h.InsertVertex(-5, -9, 0) : h.InsertVertex(-5, -5, 0) : h.InsertVertex(-9, -5, 0)
+        d(7).InsertLinearHatch(h)
+        d(8).InsertLinearDimension(New cLinearDimension With {.x1 = -9, .y1 = -9, .x2 = -5, .y2 = -9, .DirX = 1, .Distance = 2})
+        d(9).InsertAngularDimension(New cAngularDimension With {.x = -9, .y = -9, .x1 = -5, .y1 = -9, .x2 = -9, .y2 = -5, .Distance = 2})
+        Dim want()() As Double = {({-5.0, -6, -7}), ({-4.0, -5, -6}), ({-4.0, -5, -6}), ({-4.0, -5, -6}),
+            ({-4.0, -5, 7}), ({-4.0, -5, 7}), ({-4.0, -5, 7}), ({-5.0, -5, 0}), ({-5.0, -6.9, 0}), ({-6.96666666666667, -6.96666666666667, 0})}
+        For i As Integer = 0 To 9
+            Assert.Equal(want(i), ExtMax(d(i)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ABlockIsFoundPastAnEmptySlotAndNotWithoutBlocks()
+        Dim blk As New cDrawing With {.Name = "B"}
+        blk.InsertLine(New cLine With {.x2 = 2, .y2 = 3})
+        Dim dxf As New cDXF
+        Dim blocks(2) As cDrawing
+        blocks(2) = blk
+        Assert.True(dxf.InsertBlocks(blocks))
+        Dim d As New cDrawing
+        d.InsertLine(New cLine With {.x2 = 1, .y2 = 1})
+        d.InsertBlock(New cBlock With {.Name = "B", .x = 20, .y = 20})
+        Dim pairs = Save(dxf, d)
+        Assert.Equal({22.0, 23}, {After(pairs, "$EXTMAX", 10), After(pairs, "$EXTMAX", 20)})
+        ' With no blocks at all the unknown block leaves the extents alone.
+        dxf = New cDXF
+        d = New cDrawing
+        d.InsertLine(New cLine With {.x2 = 1, .y2 = 1})
+        d.InsertBlock(New cBlock With {.Name = "B", .x = -20, .y = -20})
+        pairs = Save(dxf, d)
+        Assert.Equal({0.0, 0}, {After(pairs, "$EXTMIN", 10), After(pairs, "$EXTMIN", 20)})
+    End Sub
 End Class

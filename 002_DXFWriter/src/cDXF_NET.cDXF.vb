@@ -179,6 +179,8 @@ Imports System.Runtime.InteropServices
         '
         On Error Resume Next
         iBlocks = UBound(m_Blocks)
+        ' Only a missing block list is skipped; any later error ends Save with False.
+        On Error GoTo L0
         If iBlocks <> 0 Then
             sData = sData & Add2Strings("  0", vbCrLf)
             sData = sData & Add2Strings("SECTION", vbCrLf)
@@ -246,6 +248,7 @@ Imports System.Runtime.InteropServices
         Save = IsFile(sDXFFile)
 
         sData = Nothing
+L0:
     End Function
 
     Private Sub Class_Initialize_Renamed()

@@ -13,8 +13,8 @@ Imports System.Runtime.InteropServices
     Private m_yMax As Double
     Private m_zMax As Double
     ''' <summary>
-    ''' Number of inserted objects. When an insert brings it to exactly 1, that shape seeds the
-    ''' extents before the widening checks run.
+    ''' Number of inserted objects, a block of unknown border not counted. When an insert starts
+    ''' from 0, that shape seeds the extents before the widening checks run.
     ''' </summary>
     Private m_count As Integer
     Private m_Drawing As String
@@ -66,7 +66,7 @@ Imports System.Runtime.InteropServices
         Dim xMin, yMin, zMin, xMax, yMax, zMax As Double
         ' The block's own border is shifted by its insertion point. Example: a border of 0..10 in
         ' x inserted at x = 5 gives 5..15. If no border is found, the block text is still written
-        ' and counted but the extents stay as they were.
+        ' but not counted, and the extents stay as they were.
         If oGlobals.GetBlockBorder(oBlock.Name, xMin, yMin, zMin, xMax, yMax, zMax) Then
             xMin = xMin + oBlock.x
             yMin = yMin + oBlock.y
@@ -96,6 +96,8 @@ Imports System.Runtime.InteropServices
             If m_yMax < yMax Then m_yMax = yMax
             If m_zMax < zMin Then m_zMax = zMin
             If m_zMax < zMax Then m_zMax = zMax
+        Else
+            m_count = m_count - 1
         End If
         InsertBlock = True
     End Function
@@ -105,12 +107,15 @@ Imports System.Runtime.InteropServices
         If oCircle Is Nothing Then Exit Function
         m_Drawing = m_Drawing & oCircle.DxfCircle
         m_count = m_count + 1
-        ' Only the lower corner is seeded from the centre; the radius checks below move the bounds
+        ' Both corners are seeded from the centre; the radius checks below move the bounds
         ' out. Example: a first circle at (10,4,0) with r = 3 gives x 7..13, y 1..7, z -3..3.
         If m_count = 1 Then
             m_xMin = oCircle.x
             m_yMin = oCircle.y
             m_zMin = oCircle.z
+            m_xMax = oCircle.x
+            m_yMax = oCircle.y
+            m_zMax = oCircle.z
         End If
         If m_xMin > oCircle.x - oCircle.r Then m_xMin = oCircle.x - oCircle.r
         If m_yMin > oCircle.y - oCircle.r Then m_yMin = oCircle.y - oCircle.r
@@ -129,6 +134,9 @@ Imports System.Runtime.InteropServices
             m_xMin = oText.x
             m_yMin = oText.y
             m_zMin = oText.z
+            m_xMax = oText.x
+            m_yMax = oText.y
+            m_zMax = oText.z
         End If
         Dim d As Double
         ' Text size is approximated as height times character count and applied in every
@@ -152,6 +160,9 @@ Imports System.Runtime.InteropServices
             m_xMin = oPoint.x
             m_yMin = oPoint.y
             m_zMin = oPoint.z
+            m_xMax = oPoint.x
+            m_yMax = oPoint.y
+            m_zMax = oPoint.z
         End If
         If m_xMin > oPoint.x Then m_xMin = oPoint.x
         If m_yMin > oPoint.y Then m_yMin = oPoint.y
@@ -227,6 +238,9 @@ Imports System.Runtime.InteropServices
             m_xMin = oArc.x
             m_yMin = oArc.y
             m_zMin = oArc.z
+            m_xMax = oArc.x
+            m_yMax = oArc.y
+            m_zMax = oArc.z
         End If
         If m_xMin > oArc.x - oArc.R Then m_xMin = oArc.x - oArc.R
         If m_yMin > oArc.y - oArc.R Then m_yMin = oArc.y - oArc.R
@@ -245,6 +259,9 @@ Imports System.Runtime.InteropServices
             m_xMin = oRegularPolygon.x
             m_yMin = oRegularPolygon.y
             m_zMin = oRegularPolygon.z
+            m_xMax = oRegularPolygon.x
+            m_yMax = oRegularPolygon.y
+            m_zMax = oRegularPolygon.z
         End If
         ' Only x and y are widened, by R around the centre. z keeps its seeded or earlier values.
         If m_xMin > oRegularPolygon.x - oRegularPolygon.R Then m_xMin = oRegularPolygon.x - oRegularPolygon.R
@@ -262,6 +279,9 @@ Imports System.Runtime.InteropServices
             m_xMin = oEllipse.x
             m_yMin = oEllipse.y
             m_zMin = oEllipse.z
+            m_xMax = oEllipse.x
+            m_yMax = oEllipse.y
+            m_zMax = oEllipse.z
         End If
         ' x is widened by aR and y by bR; z is left unchanged. Example: a first ellipse at (0,0)
         ' with aR = 4, bR = 2 gives x -4..4, y -2..2.
@@ -324,6 +344,9 @@ Imports System.Runtime.InteropServices
             m_xMin = oRectangle.x
             m_yMin = oRectangle.y
             m_zMin = oRectangle.z
+            m_xMax = oRectangle.x
+            m_yMax = oRectangle.y
+            m_zMax = oRectangle.z
         End If
         ' The box extends Width and Height to both sides of (x, y), and z is not changed. Example:
         ' at (10,10) with Width 4 and Height 2 it covers x 6..14, y 8..12.
@@ -337,10 +360,10 @@ Imports System.Runtime.InteropServices
     Public Function InsertLinearHatch(ByRef oLinearHatch As cLinearHatch) As Boolean
         If oLinearHatch Is Nothing Then Exit Function
         m_Drawing = m_Drawing & oLinearHatch.DxfHatch
-        ' The count grows by the number of objects the hatch reports. The seeding below therefore
-        ' runs only when that total comes to exactly 1.
+        ' The count grows by the number of objects the hatch reports. The seeding below runs
+        ' when the hatch is the first thing inserted.
         m_count = m_count + oLinearHatch.HatchObjects
-        If m_count = 1 Then
+        If m_count = oLinearHatch.HatchObjects Then
             m_xMin = oLinearHatch.xMin
             m_yMin = oLinearHatch.yMin
             m_zMin = oLinearHatch.zMin
@@ -366,10 +389,10 @@ Imports System.Runtime.InteropServices
     Public Function InsertLinearDimension(ByRef oLinearDimension As cLinearDimension) As Boolean
         If oLinearDimension Is Nothing Then Exit Function
         m_Drawing = m_Drawing & oLinearDimension.DxfLinearDimension
-        ' The count grows by the dimension's object count, so the seeding below runs only when the
-        ' total comes to exactly 1.
+        ' The count grows by the dimension's object count; the seeding below runs when the
+        ' dimension is the first thing inserted.
         m_count = m_count + oLinearDimension.DimensionObjects
-        If m_count = 1 Then
+        If m_count = oLinearDimension.DimensionObjects Then
             m_xMin = oLinearDimension.xMin
             m_yMin = oLinearDimension.yMin
             m_zMin = oLinearDimension.zMin
@@ -395,10 +418,10 @@ Imports System.Runtime.InteropServices
     Public Function InsertAngularDimension(ByRef oAngularDimension As cAngularDimension) As Boolean
         If oAngularDimension Is Nothing Then Exit Function
         m_Drawing = m_Drawing & oAngularDimension.DxfAngularDimension
-        ' The count grows by the dimension's object count, so the seeding below runs only when the
-        ' total comes to exactly 1.
+        ' The count grows by the dimension's object count; the seeding below runs when the
+        ' dimension is the first thing inserted.
         m_count = m_count + oAngularDimension.DimensionObjects
-        If m_count = 1 Then
+        If m_count = oAngularDimension.DimensionObjects Then
             m_xMin = oAngularDimension.xMin
             m_yMin = oAngularDimension.yMin
             m_zMin = oAngularDimension.zMin
