@@ -4,7 +4,7 @@ Option Explicit On
 Module ModGen
 
     Public fDemoMode As Boolean
-    Private TempFilePaths() As String
+    Private TempFilePaths(0) As String
 
 #Region "FILE SYSTEM GENERAL"
     ''' <summary>
@@ -570,13 +570,17 @@ Gaga1:
         If PathName = String.Empty Then PathName = GetTempDir()
         Dim sFile As String = System.IO.Path.GetTempFileName()
         Dim FileName As String = System.IO.Path.GetFileName(sFile)
-        AddToTempFiles(FileName)
+        ' The file created here and the name returned, in PathName, are both kept for
+        ' DeleteProgamTempFiles.
+        AddToTempFiles(sFile)
+        sFile = System.IO.Path.Combine(DeNormalizePath(PathName), FileName)
         If Prefix <> String.Empty Then
             ' Path.GetTempFileName creates the file and names it starting with "tmp". Those three
             ' characters are replaced, so tmp1A2B.tmp becomes ~gs21A2B.tmp. No file with the new
             ' name is created here.
             sFile = sFile.Replace(FileName, (Prefix & Microsoft.VisualBasic.Right(FileName, FileName.Length - 3)))
         End If
+        AddToTempFiles(sFile)
         Return sFile
 
     End Function
