@@ -79,4 +79,11 @@ Public Class Svg2DxfPathTests
         ' Unequal radii: the end point alone.
         Assert.Equal("0,0 10,0 20,0", p(2))
     End Sub
+
+    <Fact>
+    Public Sub PathsLongerThan32767Characters()
+        Dim n = Enumerable.Range(1, 1300)
+        Assert.Equal("0,0 " & String.Join(" ", n.Select(Function(i) i & ".123,-" & i & ".877")),
+                     Polylines("M0 0" & String.Concat(n.Select(Function(i) " L" & i & ".1234567 " & i & ".8765432"))).Single())
+    End Sub
 End Class

@@ -53,4 +53,13 @@ Public Class Svg2DxfTextTests
         Dim d As String = Convert("<text x=""1"" y=""2"" font-size=""12pt"">Pt</text>")
         Assert.InRange(Val(Text(d, "Pt")("40")), 1.5, 3.5)
     End Sub
+
+    <Fact>
+    Public Sub TspansStartAtTheTextXOnAPixelPage()
+        ' A page of plain numbers and no viewBox takes them as px: 100 px is 2.8 units.
+        Dim d As String = ConvertSvg("<svg xmlns=""http://www.w3.org/2000/svg"" width=""500"" height=""500"">" &
+            "<text x=""100"" y=""50"" font-size=""8""><tspan>Hi</tspan></text><text x=""100"" y=""80"" font-size=""8"">Plain</text></svg>")
+        Assert.Equal(2.8, Val(Text(d, "Plain")("10")), 6)
+        Assert.Equal(2.8, Val(Text(d, "Hi")("10")), 6)
+    End Sub
 End Class

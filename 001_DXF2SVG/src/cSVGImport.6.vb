@@ -16,7 +16,7 @@ Partial Friend Class cSVGImport
         Dim rx, ry, cx, cy, tmpX, tmpY, radius As Double
         Dim cpX As Double, cpY As Double
         Dim V() As Byte
-        Dim SegmentPath(,) As Short
+        Dim SegmentPath(,) As Integer
         Dim iCount As Integer
         Dim s As String
         Dim sLeft As String
@@ -239,7 +239,7 @@ Partial Friend Class cSVGImport
                             rx = cpX + cx - rx * cy
                             Dim LenArc As Double
                             If ArcSegmentsLength <> 0 Then
-                                LenArc = 6.28385308 * radius
+                                LenArc = 2 * Math.PI * radius
                                 ' Sector count is the circle length divided by ArcSegmentsLength,
                                 ' clamped to the min/max. Radius 10 with segment length 2 gives
                                 ' about 62.8 / 2, so 31 sectors. When ArcSegmentsLength is 0, the
@@ -722,9 +722,8 @@ err_:
 
             Item = Left(Item, InStr(Item, ",") - 1)
             If Left(Item, 3) = "SVG" Then
-                ' Only the fourth character of an "SVG" name is read, so the number taken is a
-                ' single digit.
-                If Val(Mid(Item, 4, 1)) > LineSvgNum Then LineSvgNum = Val(Mid(Item, 4, 1))
+                ' The number after "SVG" is read, so "SVG12" gives 12.
+                If Val(Mid(Item, 4)) > LineSvgNum Then LineSvgNum = Val(Mid(Item, 4))
             End If
         Next
         sToken = Split(sLine, ",")

@@ -397,7 +397,7 @@ GetBound:
 
 		' scan the <tspan> elements of the current <text> element
 		' for the leftmost column and the lowest baseline
-		firstspanx = ToAvaxX(SVGValX(Str(x)))
+		firstspanx = x
 		firstspany = 0
 		firstspanx1 = True
 		firstspany2 = True
@@ -864,8 +864,7 @@ GetBound:
 			iStrokeWidth = CShort(StrokeWidth / m_DefStrokeWidth)
 		End If
 		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
-		If StrokeRGB = -1 Then StrokeRGB = 0
-		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
+		iStrokeColor = NearestPaletteIndexColor(IIf(StrokeRGB = -1, 0, StrokeRGB))
 		FillPatt = Nothing
 		OpacityPercent = 100
 		' A filled circle is imported as a polygon through ImportShapeToAvax, and an unfilled one
@@ -877,14 +876,13 @@ GetBound:
 			' length 2 gives 31 segments. The result is clamped to the min and max sector counts.
 			' When ArcSegmentsLength is 0, the fixed 72 is used.
 			If ArcSegmentsLength <> 0 Then
-				ArcSegmentsLength2 = 6.28385308 * r1
+				ArcSegmentsLength2 = 2 * Math.PI * r1
 				NumArcSegments = CInt(Int(ArcSegmentsLength2 / ArcSegmentsLength))
 				If NumArcSegments < c_MinCircleSectors Then NumArcSegments = c_MinCircleSectors
 				If NumArcSegments > c_MaxCircleSectors Then NumArcSegments = c_MaxCircleSectors
 			End If
 			If oMath1.GetCircleVertices(x1, y1, r1, NumArcSegments, xShape, yShape, ShapeMat) Then
-				' StrokeRGB has already been mapped from -1 to 0 above, so the shape import
-				' receives black rather than "no stroke".
+				' A StrokeRGB of -1 reaches the shape import as "no stroke".
 				ImportCircleToAvax = ImportShapeToAvax(xShape, yShape, FillRGB, FillPattern, StrokeRGB, StrokeWidth, iStyle, OpacityPercent, mat2d)
 			End If
 		Else 'not filled
