@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports DXF2SVG
 
-''' <summary>Issues 7, 13 and 17: DXF to SVG faults on good input, one test per item.</summary>
+''' <summary>Issues 7 and 13: DXF to SVG faults on good input, one test per item.</summary>
 Public Class Dxf2SvgFaultTests
     Private Shared Function Convert(ParamArray lines() As String) As String
         Return ConvertWith(New cDXF2SVG(), lines)
@@ -136,16 +136,6 @@ Public Class Dxf2SvgFaultTests
         Dim vb() As Double = ViewBoxNumbers(svg)
         Return Math.Round(x, 6) & " " & Math.Round(vb(1) + vb(1) + vb(3) - y, 6)
     End Function
-
-    ''' <summary>Issue 17, find 2: an SVG arc across 0° gets as many points as an arc of the same sweep elsewhere.</summary>
-    <Fact>
-    Public Sub ArcAcrossZeroDegrees_KeepsItsPoints()
-        Dim counts() As Integer = {"M 59.848 48.264 A 10 10 0 0 1 59.848 51.736", "M 51.736 59.848 A 10 10 0 0 1 48.264 59.848"}.
-            Select(Function(d) Entities(ConvertSvg("<svg xmlns=""http://www.w3.org/2000/svg"" width=""100"" height=""100"" viewBox=""0 0 100 100"">" &
-                "<path fill=""none"" stroke=""black"" d=""" & d & """/></svg>")).Where(Function(e) e("0") = "VERTEX").Count()).ToArray()
-        ' Rounding in the angle loop may leave one point more or less.
-        Assert.InRange(counts(0), counts(1) - 1, counts(1) + 1)
-    End Sub
 
     ''' <summary>Issue 13, item 1: an INSERT scales the block about its base point before it rotates it.</summary>
     <Fact>

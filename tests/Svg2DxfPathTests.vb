@@ -86,4 +86,13 @@ Public Class Svg2DxfPathTests
         Assert.Equal("0,0 " & String.Join(" ", n.Select(Function(i) i & ".123,-" & i & ".877")),
                      Polylines("M0 0" & String.Concat(n.Select(Function(i) " L" & i & ".1234567 " & i & ".8765432"))).Single())
     End Sub
+
+    ''' <summary>Issue 17, find 2: an arc across 0° gets as many points as an arc of the same sweep elsewhere.</summary>
+    <Fact>
+    Public Sub ArcAcrossZeroDegreesKeepsItsPoints()
+        Dim n = Polylines("M 59.848 48.264 A 10 10 0 0 1 59.848 51.736", "M 51.736 59.848 A 10 10 0 0 1 48.264 59.848").
+            Select(Function(p) p.Split(" "c).Length).ToArray()
+        ' Rounding in the angle loop may leave one point more or less.
+        Assert.InRange(n(0), n(1) - 1, n(1) + 1)
+    End Sub
 End Class

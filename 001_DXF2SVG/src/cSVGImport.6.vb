@@ -9,7 +9,7 @@ Partial Friend Class cSVGImport
     '******************************************************************************************
     '*** Import SVG path **********************************************************************
     Private Function ImportPathToAvax(ByVal sPath As String, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double) As Integer()
-        Dim iToken As Short
+        Dim iToken As Integer
         Dim CountElement As Integer
         Dim pNumerElement As Integer
         Dim sToken() As String
@@ -406,7 +406,7 @@ err_:
         CulbeVertices = UBound(xV) > 1
     End Function
 
-    Private Sub GS_Lab_AddPath(ByRef iPoint As Short, ByRef Px() As Double, ByRef Py() As Double, ByRef h() As Integer, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double)
+    Private Sub GS_Lab_AddPath(ByRef iPoint As Integer, ByRef Px() As Double, ByRef Py() As Double, ByRef h() As Integer, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double)
         Dim i As Integer
         Dim dblWidth As Double = 100
         Dim fClose As Integer

@@ -105,9 +105,9 @@ Partial Friend Class cSVGImport
 
     ' Widths that round to zero or below, or that exceed 255, fall back to 1.
     If iWidth <= 0 Or iWidth > 255 Then iWidth = 1
-    ' -1 marks a missing stroke colour, which is drawn as black.
-    If StrokeRGB = -1 Then StrokeRGB = 0
-    iClr = NearestPaletteIndexColor(StrokeRGB)
+    ' -1 marks a missing stroke colour: its index is black's, and a filled ellipse hands the
+    ' shape import -1, "no stroke".
+    iClr = NearestPaletteIndexColor(IIf(StrokeRGB = -1, 0, StrokeRGB))
 
     ' The incoming style is discarded, so every ellipse is drawn with style 0.
     iStyle = 0
