@@ -967,7 +967,7 @@ EndDraw:
         ' in the low byte. Case and surrounding spaces are ignored. "none" gives -1. Unknown
         ' names, malformed rgb text and errors give 0, the value of black.
         On Error GoTo Fehler
-        Dim lLen, lPos, lRGBColor As Integer
+        Dim lClosePos, lPos, lRGBColor As Integer
         Dim sRGB() As String
 
         sColorName = Trim(LCase(sColorName))
@@ -1128,11 +1128,11 @@ EndDraw:
                 ' GetToken reports exactly three parts.
                 If InStr(sColorName, "rgb(") <> 0 Then
                     lPos = 5
-                    lLen = InStr(lPos, sColorName, ")")
+                    lClosePos = InStr(lPos, sColorName, ")")
                     ' At least two characters must stand between the parentheses.
-                    If lLen > lPos + 1 Then
+                    If lClosePos > lPos + 1 Then
                         '** 13.10.04
-                        sColorName = Mid(sColorName, lPos, lLen - lPos)
+                        sColorName = Mid(sColorName, lPos, lClosePos - lPos)
                         If GetToken(sColorName, sRGB, ",") = 3 Then
                             lRGBColor = RGB(CInt(Val(sRGB(1))), CInt(Val(sRGB(2))), CInt(Val(sRGB(3))))
                         End If

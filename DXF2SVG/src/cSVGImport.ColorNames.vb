@@ -9,8 +9,8 @@ Partial Friend Class cSVGImport
     ''' </summary>
     Private Function lColorByName(ByVal sColorName As String) As Integer
         Dim lRet As Integer
-        Dim twoBeginsAt As Integer
-        Dim twoEndsAt As Integer
+        Dim lPos As Integer
+        Dim lClosePos As Integer
         Dim sVals() As String
 
         ' Resume Next below skips any statement that raises. A failing assignment is simply not
@@ -174,14 +174,14 @@ Partial Friend Class cSVGImport
                 '    ... Handle unspecified css colors.
                 If ModGen.InStr(sColorName, "rgb(") > 0 Then
                     ' 5 is the position just past "rgb(" when the expression starts the string.
-                    twoBeginsAt = 5
-                    twoEndsAt = ModGen.InStr(twoBeginsAt, sColorName, ")")
+                    lPos = 5
+                    lClosePos = ModGen.InStr(lPos, sColorName, ")")
                     ' At least two characters must sit between "rgb(" and ")". Anything shorter
                     ' leaves black.
-                    If twoEndsAt > twoBeginsAt + 1 Then
+                    If lClosePos > lPos + 1 Then
                         ' For example, "rgb(10,20,30)" has ")" at 13, so 8 characters from 5 give
                         ' "10,20,30".
-                        sColorName = Mid(sColorName, twoBeginsAt, twoEndsAt - twoBeginsAt)
+                        sColorName = Mid(sColorName, lPos, lClosePos - lPos)
                         ' Exactly three parts are required, and they are read from indexes 1 to 3.
                         ' Val takes the leading number of each part and skips spaces, so " 20"
                         ' reads as 20.

@@ -138,18 +138,18 @@ ErrHndl:
 
     Private Function SetFonts(ByRef sFonts As String(), ByRef lFontsSet As Integer()) As Boolean
 
-        Dim sTmp As Integer
+        Dim lUpper As Integer
 
-        sTmp = UboundStrX(sFonts)
+        lUpper = UboundStrX(sFonts)
 
-        If sTmp < 8 Or sTmp > 247 Then
+        If lUpper < D_MinFonts Or lUpper > D_MaxFonts Then
             If m_MaxFont = 0 Then
                 InitFonts()
             End If
             Exit Function
         End If
 
-        m_MaxFont = sTmp
+        m_MaxFont = lUpper
         ReDim m_Fonts(m_MaxFont)
         ReDim m_FontsSet(m_MaxFont)
 
@@ -214,25 +214,25 @@ ErrHndl:
 
         Dim lCnt As Integer
         Dim i As Integer
-        Dim lLoop As Integer
-        Dim rs() As String = Nothing
+        Dim lFontCount As Integer
+        Dim sFontNames() As String = Nothing
         Dim sFont As String
         Dim lSetFont() As Integer = Nothing
         Dim sFontFamily() As String = Nothing
-        Dim lfNum As Integer
+        Dim lFamilyCount As Integer
         Dim iLoop As Integer
 
-        lfNum = GetToken(sTmp, sFontFamily, ",")
+        lFamilyCount = GetToken(sTmp, sFontFamily, ",")
 
-        If lfNum = 0 Then
+        If lFamilyCount = 0 Then
             Exit Function
         End If
 
-        lLoop = GetFonts(rs, lSetFont)
+        lFontCount = GetFonts(sFontNames, lSetFont)
 
-        For lCnt = 1 To lLoop
-            For i = 1 To lfNum
-                sFont = Trim(UCase(rs(lCnt)))
+        For lCnt = 1 To lFontCount
+            For i = 1 To lFamilyCount
+                sFont = Trim(UCase(sFontNames(lCnt)))
                 If sFont = vbNullString Then
                     sFont = Trim(UCase(FontName))
                 End If
@@ -243,19 +243,19 @@ ErrHndl:
             Next i
         Next lCnt
 
-        If lLoop >= 247 Then
+        If lFontCount >= D_MaxFonts Then
             Exit Function
         End If
 
         For iLoop = 0 To FontFamily.Families.Length - 1
             With FontFamily.Families(iLoop)
                 If UCase(Trim(sFontFamily(1))) = UCase(Trim(.Name)) Then
-                    ReDim Preserve rs(lLoop + 1)
-                    ReDim Preserve lSetFont(lLoop + 1)
-                    rs(lLoop + 1) = .Name
-                    lSetFont(lLoop + 1) = -1
-                    SetFonts(rs, lSetFont)
-                    GetFontNumber = lLoop + 1
+                    ReDim Preserve sFontNames(lFontCount + 1)
+                    ReDim Preserve lSetFont(lFontCount + 1)
+                    sFontNames(lFontCount + 1) = .Name
+                    lSetFont(lFontCount + 1) = -1
+                    SetFonts(sFontNames, lSetFont)
+                    GetFontNumber = lFontCount + 1
                     Exit Function
                 End If
             End With
@@ -278,7 +278,7 @@ ErrHndl:
         On Error GoTo ErrHndl
 
         Dim oXmlElm As XmlElement
-        Dim m_sName As String
+        Dim sElementName As String
         Dim sStyle As String
         Dim sx1 As Double, sy1 As Double, sx2 As Double, sy2 As Double
         Dim rx As Double, ry As Double
@@ -289,9 +289,9 @@ ErrHndl:
         Dim sFontSize As String
         Dim sHref As String, sD As String, sPoints As String
         Dim dX() As Double = Nothing, dY() As Double = Nothing
-        Dim rs() As String = Nothing
+        Dim sClassNames() As String = Nothing
         Dim sContent As String
-        Dim bVisibility As Boolean
+        Dim bIsContainer As Boolean
 
         Dim OrigFillRGB As Integer, OrigStrokeRGB As Integer
         Dim OrigStrokeWidth As Double, OrigFontSize As Double
@@ -300,16 +300,16 @@ ErrHndl:
         Dim iCounter As Integer
         Dim i As Integer
         Dim sTrans As String
-        Dim bSblock As Boolean
+        Dim bHasTransform As Boolean
         Dim dMatrix(3, 3) As Double
         Dim IDs() As Integer
         Dim iCol(0) As Integer
         Dim lColCnt As Integer = 0
-        Dim lX As Integer
-        Dim jj As Integer
+        Dim lOpenPos As Integer
+        Dim lClosePos As Integer
         Dim lCnt As Integer
-        Dim ErAcc As Boolean
-        Dim lRestype As Integer
+        Dim bHasTSpan As Boolean
+        Dim lCharSet As Integer
         Dim dTextSize As Double
         Dim lTextAngle As Double
         Dim dOpacity As Double
@@ -320,7 +320,7 @@ ErrHndl:
         Dim bStrikeOut As Boolean
         Dim sTmp As String
         Dim iFontNom As Short
-        Dim bTextOff As Boolean
+        Dim bHadText As Boolean
         Dim lLineStIn As Short
         Dim bPreserve As Boolean
 
@@ -334,13 +334,13 @@ ErrHndl:
 
                 oXmlElm = CType(xmlList.ItemOf(iCounter), XmlElement)
 
-                m_sName = oXmlElm.Name
+                sElementName = oXmlElm.Name
 
-                If Len(m_sName) = 0 Then
+                If Len(sElementName) = 0 Then
                     Continue For
                 End If
 
-                bVisibility = False
+                bIsContainer = False
                 ReDim IDs(1)
 
                 OrigFillRGB = FillRGB
@@ -356,20 +356,20 @@ ErrHndl:
 
                 If Len(m_Def) Then
                     If Len(sClass) Then
-                        lCnt = GetToken(sClass, rs, " ")
+                        lCnt = GetToken(sClass, sClassNames, " ")
                         For i = 1 To lCnt
-                            rs(i) = Trim(rs(i))
-                            lX = InStr(UCase(m_Def), "." & UCase(rs(i)) & " ")
-                            If lX = 0 Then
-                                lX = InStr(UCase(m_Def), "." & UCase(rs(i)) & "{")
+                            sClassNames(i) = Trim(sClassNames(i))
+                            lOpenPos = InStr(UCase(m_Def), "." & UCase(sClassNames(i)) & " ")
+                            If lOpenPos = 0 Then
+                                lOpenPos = InStr(UCase(m_Def), "." & UCase(sClassNames(i)) & "{")
                             End If
-                            If lX Then
-                                lX = InStr(lX, UCase(m_Def), "{")
-                                If lX Then
-                                    jj = InStr(lX, UCase(m_Def), "}")
-                                    If jj Then
-                                        If jj - lX - 1 > 0 Then
-                                            sStyle = Mid(m_Def, lX + 1, jj - lX - 1)
+                            If lOpenPos Then
+                                lOpenPos = InStr(lOpenPos, UCase(m_Def), "{")
+                                If lOpenPos Then
+                                    lClosePos = InStr(lOpenPos, UCase(m_Def), "}")
+                                    If lClosePos Then
+                                        If lClosePos - lOpenPos - 1 > 0 Then
+                                            sStyle = Mid(m_Def, lOpenPos + 1, lClosePos - lOpenPos - 1)
                                             If Len(sStyle) Then
                                                 Call GetStyle(sStyle, FillRGB, lPattern, StrokeRGB,
                                                     StrokeWidth, FontSize, bBold, bItalic, bUnderline, bStrikeOut, _
@@ -381,17 +381,17 @@ ErrHndl:
                             End If
                         Next
                     Else
-                        lX = InStr(UCase(m_Def), UCase(oXmlElm.Name) & " ")
-                        If lX = 0 Then
-                            lX = InStr(UCase(m_Def), UCase(oXmlElm.Name) & "{")
+                        lOpenPos = InStr(UCase(m_Def), UCase(oXmlElm.Name) & " ")
+                        If lOpenPos = 0 Then
+                            lOpenPos = InStr(UCase(m_Def), UCase(oXmlElm.Name) & "{")
                         End If
-                        If lX Then
-                            lX = InStr(lX, UCase(m_Def), "{")
-                            If lX Then
-                                jj = InStr(lX, UCase(m_Def), "}")
-                                If jj Then
-                                    If jj - lX - 1 > 0 Then
-                                        sStyle = Mid(m_Def, lX + 1, jj - lX - 1)
+                        If lOpenPos Then
+                            lOpenPos = InStr(lOpenPos, UCase(m_Def), "{")
+                            If lOpenPos Then
+                                lClosePos = InStr(lOpenPos, UCase(m_Def), "}")
+                                If lClosePos Then
+                                    If lClosePos - lOpenPos - 1 > 0 Then
+                                        sStyle = Mid(m_Def, lOpenPos + 1, lClosePos - lOpenPos - 1)
                                         If Len(sStyle) Then
                                             Call GetStyle(sStyle, FillRGB, lPattern, StrokeRGB,
                                                 StrokeWidth, FontSize, bBold, bItalic, bUnderline, bStrikeOut, _
@@ -416,7 +416,7 @@ ErrHndl:
                 If Len(sTrans) Then
                     GS_Lab_Trans(lColCnt, iCol, mat2d)
                     dMatrix = CType(Support.CopyArray(mat2d), Double(,))
-                    bSblock = AnalyzeTransform(sTrans, mat2d)
+                    bHasTransform = AnalyzeTransform(sTrans, mat2d)
                 End If
 
                 sFill = oXmlElm.GetAttribute("fill")
@@ -500,7 +500,7 @@ ErrHndl:
 
                 IDs(1) = 0
 
-                Select Case Trim(UCase(m_sName))
+                Select Case Trim(UCase(sElementName))
 
                     Case "LINE"
                         sx1 = SVGValX(oXmlElm.GetAttribute("x1"))
@@ -535,7 +535,7 @@ ErrHndl:
                         End If
 
                     Case "TEXT"
-                        bTextOff = True
+                        bHadText = True
                         sContent = oXmlElm.InnerText
 
                         Replacement(sContent, vbCr, "")
@@ -545,29 +545,29 @@ ErrHndl:
                             sContent = sContent.Trim()
                         End If
 
-                        lRestype = -1
+                        lCharSet = -1
 
                         If oXmlElm.NodeType <> XmlNodeType.Attribute Then
                             sx1 = SVGValX(oXmlElm.GetAttribute("x"))
                             sy1 = SVGValY(oXmlElm.GetAttribute("y"))
                             dTextSize = FontSize
-                            ErAcc = False
+                            bHasTSpan = False
                             For i = 0 To oXmlElm.ChildNodes.Count - 1
                                 If oXmlElm.ChildNodes.Item(i).NodeType = XmlNodeType.Element Then
                                     If UCase(oXmlElm.ChildNodes.Item(i).Name) = "TSPAN" Then
-                                        ErAcc = True
+                                        bHasTSpan = True
                                         Exit For
                                     End If
                                 End If
                             Next i
-                            If Not ErAcc Then
+                            If Not bHasTSpan Then
                                 IDs(1) = ImportTextToAvax(sContent, sx1, sy1, dTextSize,
                                      lTextAngle, FillRGB, StrokeRGB, StrokeWidth, _
                                      bBold, bItalic, bUnderline, bStrikeOut, iFontNom, _
-                                           lRestype, mat2d)
+                                           lCharSet, mat2d)
 
                             Else
-                                If dTextSize = 0 Then dTextSize = 1 Else dTextSize = dTextSize / 0.9!
+                                If dTextSize = 0 Then dTextSize = 1 Else dTextSize = dTextSize / SVGTextHeightFactor
                                 IDs(1) = ImportDocumentToAvax(oXmlElm, sx1, sy1, dTextSize,
                                     lTextAngle, FillRGB, StrokeWidth, bBold, bItalic, _
                                                   bUnderline, bStrikeOut, iFontNom, _
@@ -616,7 +616,7 @@ ErrHndl:
                                 End If
                                 sHref = oXmlElm.GetAttribute(oXmlElm.Attributes(i).Name)
                                 sProp(sProp.Length - 1) = oXmlElm.Attributes(i).Name & "=" & QuoteString(sHref)
-                                bVisibility = True
+                                bIsContainer = True
                             End If
                         Next
 
@@ -626,7 +626,7 @@ ErrHndl:
                         ReDim sProp(0)
 
                     Case "G"
-                        bVisibility = True
+                        bIsContainer = True
 
                         lObjects = m_Handle
                         ScanSVGDocument(oXmlElm.ChildNodes, FillRGB, _
@@ -674,7 +674,7 @@ ErrHndl:
                         End If
 
                     Case "SVG"
-                        bVisibility = True
+                        bIsContainer = True
                         ScanSVGDocument(oXmlElm.ChildNodes, FillRGB, StrokeRGB,
                                         StrokeWidth, FontSize, mat2d)
 
@@ -683,7 +683,7 @@ ErrHndl:
                 If IDs(1) <> 0 And sID <> vbNullString Then
                 End If
 
-                If Not bVisibility And UBound(IDs) <> 0 Then
+                If Not bIsContainer And UBound(IDs) <> 0 Then
                     If ArrayHasTrans(mat2d) Then
                         ReDim Preserve iCol(lColCnt + UBound(IDs))
                         For i = 1 To UBound(IDs)
@@ -699,7 +699,7 @@ ErrHndl:
                 ' Font and pattern settings hold for their own element only.
                 bBold = False : bItalic = False : bUnderline = False : bStrikeOut = False
                 iFontNom = 0 : lPattern = 0
-                If bSblock Then
+                If bHasTransform Then
                     GS_Lab_Trans(lColCnt, iCol, mat2d)
                     mat2d = CType(Support.CopyArray(dMatrix), Double(,))
                 End If
@@ -709,7 +709,7 @@ ErrHndl:
 
         GS_Lab_Trans(lColCnt, iCol, mat2d)
 
-        If bTextOff Then
+        If bHadText Then
         End If
 
         Exit Sub

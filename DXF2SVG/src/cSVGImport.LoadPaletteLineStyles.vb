@@ -45,18 +45,18 @@ Partial Friend Class cSVGImport
     ''' and leaves the run unchanged.
     ''' </summary>
     Private Function BuildIdAttribute(ByRef sId As String) As String
-        Static PathSource As String
-        Static PendingCount As Integer
+        Static sLastId As String
+        Static iRepeatCount As Integer
         Dim sResult As String
         If Len(sId) <> 0 Then
-            If PathSource = sId Then
-                PendingCount = PendingCount + 1
-                sResult = " id=""" & sId & "-" & VB6.Format(PendingCount) & """"
+            If sLastId = sId Then
+                iRepeatCount = iRepeatCount + 1
+                sResult = " id=""" & sId & "-" & VB6.Format(iRepeatCount) & """"
             Else
                 sResult = " id=""" & sId & """"
-                PendingCount = 0
+                iRepeatCount = 0
             End If
-            PathSource = sId
+            sLastId = sId
         Else
             sResult = ""
         End If
@@ -96,8 +96,8 @@ Partial Friend Class cSVGImport
             Dim dScaleY As Double
             ' 567 twips per cm divided by twips per pixel gives pixels per cm. Multiplied by cm
             ' per viewBox unit, this is pixels per unit.
-            Dim dScaleX As Double = m_WidthCM / m_ViewBoxWidth * 567 / VB6.TwipsPerPixelX
-            dScaleY = m_HeightCM / m_ViewBoxHeight * 567 / VB6.TwipsPerPixelY
+            Dim dScaleX As Double = m_WidthCM / m_ViewBoxWidth * C_TwipsPerCm / VB6.TwipsPerPixelX
+            dScaleY = m_HeightCM / m_ViewBoxHeight * C_TwipsPerCm / VB6.TwipsPerPixelY
             ' Half the diagonal of the x and y scales, truncated. At 0.378 px per unit on both
             ' axes, a size of 20 gives 5. A zero-sized viewBox returns 0.
             Dim dSize As Double = Math.Sqrt(dScaleX ^ 2 + dScaleY ^ 2) * FontSizem / 2
@@ -128,8 +128,8 @@ Partial Friend Class cSVGImport
     End Function
 
     Private Function ImportSVGFile(ByVal sSVGFile As String, ByRef X As Double, ByRef Y As Double, ByRef z As Double, ByRef sProperties() As String) As Boolean
-        Dim lLevel, lGroup As Integer
-        Dim dOffsetX, dOffsetY As Double
+        Dim lFillRGB, lStrokeRGB As Integer
+        Dim dStrokeWidth, dFontSize As Double
         Dim sTokens() As String
         ' On any error the message goes to the console and the next statement runs, so the
         ' function still reaches True after a failed step. Only a file that does not load as XML
@@ -234,7 +234,7 @@ Partial Friend Class cSVGImport
         sProp = VB6.CopyArray(sProperties)
         ' The top-level scan starts from the identity transform.
         oMath1.MATidn(dMatrix)
-        ScanSVGDocument(m_xmlDoc.DocumentElement.ChildNodes, lLevel, lGroup, dOffsetX, dOffsetY, dMatrix)
+        ScanSVGDocument(m_xmlDoc.DocumentElement.ChildNodes, lFillRGB, lStrokeRGB, dStrokeWidth, dFontSize, dMatrix)
         ImportSVGFile = True
         m_xmlDoc = Nothing
         Exit Function
@@ -244,7 +244,7 @@ ErrorHandler:
     End Function
 
     Private Function GetDefaultColors(ByRef RGBColors() As Integer) As Integer
-        Dim iMax As Integer = 15
+        Dim iMax As Integer = D_MaxClr
         ReDim RGBColors(iMax)
         RGBColors(0) = RGB(255, 255, 255)
         RGBColors(1) = RGB(255, 0, 0)
@@ -285,7 +285,7 @@ ErrorHandler:
         Dim lUpper As Integer = UboundLngX(ClrPalette0)
         ' Accepts 16 to 256 entries. Anything else, including an unallocated array, for which
         ' UboundLngX gives 0, restores the defaults and returns False.
-        If lUpper < 15 Or lUpper > 255 Then
+        If lUpper < c_MinAvaxColors Or lUpper > c_MaxAvaxColors Then
             InitPalette()
         Else
             m_MaxClr = CShort(UboundLngX(ClrPalette0))
@@ -339,18 +339,18 @@ ErrorHandler:
         ' Special indices: -1 and 256 give the background, 257 the grid, 258 the current colour
         ' (or the selection colour if it lies past the palette), 259 gives 1 on a black background
         ' and 0 otherwise.
-        If index0 = -1 Or index0 = 256 Then
+        If index0 = -1 Or index0 = c_BackgroundColorIndex Then
             lClr = lBack
-        ElseIf index0 = 257 Then
+        ElseIf index0 = c_GridColorIndex Then
             lClr = cCheckWithBackground(GridRGBColor, True)
-        ElseIf index0 = 258 Then
+        ElseIf index0 = c_SelectionColorIndex Then
             If Not (CurrentColor > m_MaxClr) Then
                 lClr = ColorPalette(CurrentColor)
                 lClr = cCheckWithBackground(lClr, True)
             Else
                 lClr = cCheckWithBackground(SelectionRGBColor, True)
             End If
-        ElseIf index0 = 259 Then
+        ElseIf index0 = c_CrossHairColorIndex Then
             If lBack = 0 Then
                 lClr = -1
                 If lClr < 0 Then lClr = 0 - lClr
@@ -510,7 +510,7 @@ ErrorHandler:
         Dim fResult As Boolean
         Dim lUpper As Integer = UboundStrX(sLineStyles)
         ' Accepts upper bounds 1..255. Element 0 is copied but never read as a style.
-        If lUpper < 1 Or lUpper > 255 Then
+        If lUpper < 1 Or lUpper > c_MaxAvaxLineStyles Then
             InitLineStyles()
         Else
             m_MaxLineStyles = CShort(lUpper)

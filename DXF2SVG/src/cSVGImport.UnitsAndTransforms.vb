@@ -3,8 +3,7 @@ Option Explicit On
 
 Imports System.Xml.XPath
 Imports System.Math
-Imports Weldelia_Software.DXFWriter
-Imports Weldelia_Software.DXFWriter.DXFConst
+Imports DXFWriter
 
 Partial Friend Class cSVGImport
 

@@ -192,24 +192,20 @@ Partial Friend Class cSVGImport
 
     ''' <summary>
     ''' Returns "" for an empty name, or one with neither a backslash nor a dot; otherwise it
-    ''' returns the first lErr characters found by findinstrlast.
+    ''' returns the first lLastSlash characters found by findinstrlast.
     ''' </summary>
     Private Function sTrimFPath(ByRef sFile As String) As String
-        Dim l As Double
-        Dim k As String
-        Dim lErr As Double
+        Dim lLastSlash As Double
 
         sTrimFPath = ""
         If Len(sFile) = 0 Then Exit Function
         If InStr(sFile, "\") = 0 And InStr(sFile, ".") = 0 Then Exit Function
 
-        l = 1
-        k = "\"
-        Call findinstrlast(l, sFile, k, lErr)
+        Call findinstrlast(1, sFile, "\", lLastSlash)
 
-        ' lErr is a Double tested as a Boolean, so any nonzero value counts; at zero the result
+        ' lLastSlash is a Double tested as a Boolean, so any nonzero value counts; at zero the result
         ' stays "".
-        If lErr Then sTrimFPath = Mid$(sFile, 1, lErr)
+        If lLastSlash Then sTrimFPath = Mid$(sFile, 1, lLastSlash)
     End Function
 
 
@@ -218,16 +214,15 @@ Partial Friend Class cSVGImport
     ''' 210 x 297 view box gives 0.1 cm per unit on each axis and a diagonal of 0.1414; a stroke of
     ''' 10 gives 1.414 cm, 801.9 twips, 53.5 px at 15 twips per pixel, then 26 after halving.
     ''' </summary>
-    Private Function lStrokeWidthByName(ByRef mStrokeWidth As String) As Double
-        Dim lStrokeWidthX, lStrokeWidthY, l As Double
+    Private Function lStrokeWidthByName(ByRef sStrokeWidth As String) As Double
+        Dim dScaleX, dScaleY, l As Double
 
         ' With no usable view box this exits with the default 0, not the minimum of 1 below.
         If m_ViewBoxWidth = 0 Or m_ViewBoxHeight = 0 Then Exit Function
-        lStrokeWidthX = (m_WidthCM / m_ViewBoxWidth)
-        lStrokeWidthY = (m_HeightCM / m_ViewBoxHeight)
-        ' Combines both axis scales, so a uniform scale s becomes s times 1.414; 567 twips per cm
-        ' matches C_TwipsPerCm.
-        l = Sqrt(lStrokeWidthX ^ 2 + lStrokeWidthY ^ 2) * SVGValX(mStrokeWidth) * 567 / TwipsPerPixelX
+        dScaleX = (m_WidthCM / m_ViewBoxWidth)
+        dScaleY = (m_HeightCM / m_ViewBoxHeight)
+        ' Combines both axis scales, so a uniform scale s becomes s times 1.414.
+        l = Sqrt(dScaleX ^ 2 + dScaleY ^ 2) * SVGValX(sStrokeWidth) * C_TwipsPerCm / TwipsPerPixelX
 
         ' Int rounds down; any result under 1 is raised to 1, so no stroke maps to zero width.
         l = Int(l / 2)
