@@ -77,21 +77,21 @@ Partial Friend Class cSVGImport
     Dim iRV As Integer 'Function return value
 
     Dim iSectors As Integer
-    Dim iFlash, iClr, iWidth As Short
+    Dim iLayer, iClr, iWidth As Short
     Dim xBez() As Double, yBez() As Double, zBez() As Double
     Dim AvxFill As AvaxFill_t
     Dim fUseVertices As Boolean
-    Dim PolyLineScale As Double
+    Dim OpacityPercentage As Double
 
     fUseVertices = False
-    PolyLineScale = 100
+    OpacityPercentage = 100
     iSectors = c_CircleSectors
 
     'CENTER POINT
     x1 = ToAvaxX(x1)
     y1 = ToAvaxY(y1)
 
-    iFlash = m_iLayer
+    iLayer = m_iLayer
 
     ' In px units the stroke width is used directly. Otherwise it is counted in multiples of
     ' m_DefStrokeWidth, which is forced to 0.001 when zero to avoid division by zero. A
@@ -124,7 +124,7 @@ Partial Friend Class cSVGImport
       End If
 
       If oMath1.GetEllipseVertices(x1, y1, r1, r2, iSectors, xBez, yBez, zBez) Then
-        iRV = ImportShapeToAvax(xBez, yBez, FillRGB, 0, StrokeRGB, StrokeWidth, iStyle, PolyLineScale, mat2d)
+        iRV = ImportShapeToAvax(xBez, yBez, FillRGB, 0, StrokeRGB, StrokeWidth, iStyle, OpacityPercentage, mat2d)
       End If
     Else
       ' fUseVertices is set False above, so an unfilled ellipse always goes to Add_Ellipse as a
@@ -150,12 +150,12 @@ Partial Friend Class cSVGImport
           fPolylineOn = True 'Data supplied is a polyline
           AvxFill.lFlags = CreatePatternFlags(fStretchXOn, fStretchYOn, fBackgroundOn, fBorderOff, fPolylineOn)
 
-          iRV = Add_Shape(xBez, yBez, zBez, AvxFill, sProp, iClr, iWidth, iStyle, iFlash, AvaxShapeType.Ellipse_s, mat2d)
+          iRV = Add_Shape(xBez, yBez, zBez, AvxFill, sProp, iClr, iWidth, iStyle, iLayer, AvaxShapeType.Ellipse_s, mat2d)
         Else
-          iRV = Add_Ellipse(x1, y1, _elevation, r1, r2, iClr, iWidth, iStyle, iFlash, sProp, mat2d)
+          iRV = Add_Ellipse(x1, y1, _elevation, r1, r2, iClr, iWidth, iStyle, iLayer, sProp, mat2d)
         End If
       Else
-        iRV = Add_Ellipse(x1, y1, _elevation, r1, r2, iClr, iWidth, iStyle, iFlash, sProp, mat2d)
+        iRV = Add_Ellipse(x1, y1, _elevation, r1, r2, iClr, iWidth, iStyle, iLayer, sProp, mat2d)
       End If
     End If
 
@@ -189,10 +189,10 @@ L0:
 
     Dim iRV As Integer 'Function return value
 
-    Dim PolyLineScale As Double
+    Dim OpacityPercentage As Double
     Dim i As Integer
 
-    PolyLineScale = 100
+    OpacityPercentage = 100
 
     '-----draw the circle
 
@@ -221,10 +221,8 @@ L0:
       Dim xCenter As Double = x1 + r1
       Dim yCenter As Double = y1 + r2
 
-      Dim a As Double = r1
-      Dim b As Double = r2
       i = 0
-      If oMath1.GetEllipseVertices(xCenter, yCenter, a, b, c_CircleSectors, xBez1, yBez1, zBez1) Then
+      If oMath1.GetEllipseVertices(xCenter, yCenter, r1, r2, c_CircleSectors, xBez1, yBez1, zBez1) Then
 
         'now the inverse procedure for the arc is drawn , the use is to get the righr semi circle
         For ib = 36 To 54
@@ -287,7 +285,7 @@ L0:
       xBez(i) = ToAvaxX(xBez(i))
       yBez(i) = ToAvaxY(yBez(i))
     Next i
-    iRV = ImportShapeToAvax(xBez, yBez, FillRGB, 0, StrokeRGB, StrokeWidth, iStyle, PolyLineScale, mat2d)
+    iRV = ImportShapeToAvax(xBez, yBez, FillRGB, 0, StrokeRGB, StrokeWidth, iStyle, OpacityPercentage, mat2d)
     ' Evaluate the options
     MainExplodeStr()
 
@@ -332,8 +330,8 @@ L0:
 
     ' Centimetres per view box unit, times 567 twips per centimetre, divided by twips per pixel,
     ' gives pixels per view box unit. With uX = uY = 1, a 12 pt font gives 2*12/1.414, about 17.
-    uX = m_WidthCM / m_ViewBoxWidth * 567 / Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelX
-    uY = m_HeightCM / m_ViewBoxHeight * 567 / Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelY
+    uX = m_WidthCM / m_ViewBoxWidth * C_TwipsPerCm / Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelX
+    uY = m_HeightCM / m_ViewBoxHeight * C_TwipsPerCm / Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelY
     pFontSize = 2 * (pFontSizePt) / Sqrt(uX ^ 2 + uY ^ 2)
   End Function
 

@@ -9,7 +9,7 @@ Partial Friend Class cSVGImport
     '******************************************************************************************
     '*** Import SVG path **********************************************************************
     Private Function ImportPathToAvax(ByVal sPath As String, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double) As Integer()
-        Dim iToken As Integer
+        Dim iPoint As Integer
         Dim CountElement As Integer
         Dim pNumerElement As Integer
         Dim sToken() As String
@@ -22,7 +22,7 @@ Partial Friend Class cSVGImport
         Dim sLeft As String
         Dim Px() As Double, Py() As Double
         Dim k As Integer
-        Dim Ciclesector As Integer
+        Dim iSectors As Integer
         Dim h() As Integer
 
         Dim ArX() As Double
@@ -39,7 +39,7 @@ Partial Friend Class cSVGImport
         On Error GoTo err_
         If Len(sPath) = 0 Then Exit Function
 
-        Ciclesector = c_CircleSectors
+        iSectors = c_CircleSectors
         ReDim Px(1000)
         ReDim Py(1000)
         s = " "
@@ -98,7 +98,7 @@ Partial Friend Class cSVGImport
                     CountElement = GetToken(sLeft, sToken, s)
                     ' A moveto while points are pending ends the current subpath, which is stored
                     ' as a separate shape before the new subpath starts.
-                    If SegmentPath(1, ln) = 77 Then GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
+                    If SegmentPath(1, ln) = 77 Then GS_Lab_AddPath(iPoint, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
 
                     ' With an odd number of values, only the first pair is kept, or nothing if
                     ' there is a single value. For example, 5 values keep 1 pair and 1 value keeps
@@ -114,12 +114,12 @@ Partial Friend Class cSVGImport
                     For pNumerElement = 1 To CountElement Step 2
                         tmpX = SVGValX(sToken(pNumerElement))
                         tmpY = SVGValY(sToken(pNumerElement + 1))
-                        iToken = iToken + 1
+                        iPoint = iPoint + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
+                        If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
 
-                        Px(iToken) = tmpX
-                        Py(iToken) = tmpY
+                        Px(iPoint) = tmpX
+                        Py(iPoint) = tmpY
                     Next
 
                 Case 108, 109
@@ -127,7 +127,7 @@ Partial Friend Class cSVGImport
                     'Draws a line from the current point to the given (x,y) coordinate, which becomes the new current point.
                     'A second moveto in the middle of a path is implicitly a lineto command. Implicit lineto commands are also created when the coordinate list for a moveto command contains more than one coordinate.
                     CountElement = GetToken(sLeft, sToken, s)
-                    If SegmentPath(1, ln) = 109 Then GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
+                    If SegmentPath(1, ln) = 109 Then GS_Lab_AddPath(iPoint, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
 
                     If CountElement Mod 2 <> 0 Then
                         If CountElement > 2 Then
@@ -142,12 +142,12 @@ Partial Friend Class cSVGImport
                         ' carries across commands and subpaths and starts at 0.
                         tmpX = tmpX + SVGValX(sToken(pNumerElement))
                         tmpY = tmpY + SVGValY(sToken(pNumerElement + 1))
-                        iToken = iToken + 1
+                        iPoint = iPoint + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
+                        If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
 
-                        Px(iToken) = tmpX
-                        Py(iToken) = tmpY
+                        Px(iPoint) = tmpX
+                        Py(iPoint) = tmpY
                     Next
 
                 Case 72, 104
@@ -165,12 +165,12 @@ Partial Friend Class cSVGImport
                             tmpX = tmpX + SVGValX(sToken(pNumerElement))
                         End If
 
-                        iToken = iToken + 1
+                        iPoint = iPoint + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
+                        If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
 
-                        Px(iToken) = tmpX
-                        Py(iToken) = tmpY
+                        Px(iPoint) = tmpX
+                        Py(iPoint) = tmpY
                     Next
 
                 Case 86, 118
@@ -186,12 +186,12 @@ Partial Friend Class cSVGImport
                             tmpY = tmpY + SVGValY(sToken(pNumerElement))
                         End If
 
-                        iToken = iToken + 1
+                        iPoint = iPoint + 1
 
-                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
+                        If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
 
-                        Px(iToken) = tmpX
-                        Py(iToken) = tmpY
+                        Px(iPoint) = tmpX
+                        Py(iPoint) = tmpY
                     Next
 
                 Case 65, 97
@@ -244,9 +244,9 @@ Partial Friend Class cSVGImport
                                 ' clamped to the min/max. Radius 10 with segment length 2 gives
                                 ' about 62.8 / 2, so 31 sectors. When ArcSegmentsLength is 0, the
                                 ' default c_CircleSectors is kept.
-                                Ciclesector = Int(LenArc / ArcSegmentsLength)
-                                If Ciclesector < c_MinCircleSectors Then Ciclesector = c_MinCircleSectors
-                                If Ciclesector > c_MaxCircleSectors Then Ciclesector = c_MaxCircleSectors
+                                iSectors = Int(LenArc / ArcSegmentsLength)
+                                If iSectors < c_MinCircleSectors Then iSectors = c_MinCircleSectors
+                                If iSectors > c_MaxCircleSectors Then iSectors = c_MaxCircleSectors
                             End If
 
 
@@ -255,24 +255,24 @@ Partial Friend Class cSVGImport
                             ' direction. For flag 0 it runs from the end to the start and is read
                             ' backwards. The start point, stored already, is skipped.
                             k = Val(sToken(pNumerElement + 4))
-                            If oMath1.GetArcVertices(IIf(k, cpX, tmpX), IIf(k, cpY, tmpY), IIf(k, tmpX, cpX), IIf(k, tmpY, cpY), rx, ry, Ciclesector, ArX, ArY, ArZ, False) Then
+                            If oMath1.GetArcVertices(IIf(k, cpX, tmpX), IIf(k, cpY, tmpY), IIf(k, tmpX, cpX), IIf(k, tmpY, cpY), rx, ry, iSectors, ArX, ArY, ArZ, False) Then
                                 For ArcSegment = IIf(k, 2, UBound(ArX) - 1) To IIf(k, UBound(ArX), 1) Step 2 * k - 1
-                                    iToken = iToken + 1
-                                    If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
-                                    Px(iToken) = ArX(ArcSegment)
-                                    Py(iToken) = ArY(ArcSegment)
+                                    iPoint = iPoint + 1
+                                    If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
+                                    Px(iPoint) = ArX(ArcSegment)
+                                    Py(iPoint) = ArY(ArcSegment)
 
 
                                 Next
                             End If
 
                         Else
-                            iToken = iToken + 1
+                            iPoint = iPoint + 1
 
-                            If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
+                            If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
 
-                            Px(iToken) = tmpX
-                            Py(iToken) = tmpY
+                            Px(iPoint) = tmpX
+                            Py(iPoint) = tmpY
                         End If
 
 
@@ -335,19 +335,19 @@ Partial Friend Class cSVGImport
                         tmpX = pxV(k)
                         tmpY = pyV(k)
                     Next
-                    If CulbeVertices(AvaxPolylineType.Bezier_pt, pxV, pyV, ArX, ArY, ArZ, avIndex) = True Then
+                    If CubicBezierVertices(AvaxPolylineType.Bezier_pt, pxV, pyV, ArX, ArY, ArZ, avIndex) = True Then
 
                         ' The first vertex is the current point, stored already.
                         For pNumerElement = 2 To UBound(ArX)
 
-                            iToken = iToken + 1
+                            iPoint = iPoint + 1
 
-                            If iToken > 1000 Then
-                                ReDim Preserve Px(iToken)
-                                ReDim Preserve Py(iToken)
+                            If iPoint > 1000 Then
+                                ReDim Preserve Px(iPoint)
+                                ReDim Preserve Py(iPoint)
                             End If
-                            Px(iToken) = ArX(pNumerElement)
-                            Py(iToken) = ArY(pNumerElement)
+                            Px(iPoint) = ArX(pNumerElement)
+                            Py(iPoint) = ArY(pNumerElement)
 
                         Next
                     End If
@@ -355,20 +355,20 @@ Partial Friend Class cSVGImport
                 Case 90, 122
                     'Z and z - closepath command
                     'Connects the current point with the initial point of the current subpath, closing the current subpath
-                    If iToken > 0 Then
+                    If iPoint > 0 Then
                         ' After closing, the current point returns to the subpath start, so a
                         ' relative command that follows measures from there. Px(1) is still in SVG
                         ' units at this point.
                         tmpX = Px(1)
                         tmpY = Py(1)
 
-                        iToken = iToken + 1
-                        If iToken > 1000 Then ReDim Preserve Px(iToken), Py(iToken)
-                        Px(iToken) = tmpX
-                        Py(iToken) = tmpY
+                        iPoint = iPoint + 1
+                        If iPoint > 1000 Then ReDim Preserve Px(iPoint), Py(iPoint)
+                        Px(iPoint) = tmpX
+                        Py(iPoint) = tmpY
                         ' Appends the start point to close the ring, then stores the subpath as a
-                        ' shape and resets iToken and Px/Py.
-                        GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
+                        ' shape and resets iPoint and Px/Py.
+                        GS_Lab_AddPath(iPoint, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
                     End If
                 Case Else
             End Select
@@ -376,7 +376,7 @@ Partial Friend Class cSVGImport
 
 
         ' Flushes points left after the last Z or M. It does nothing when none remain.
-        GS_Lab_AddPath(iToken, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
+        GS_Lab_AddPath(iPoint, Px, Py, h, FillRGB, StrokeRGB, StrokeWidth, iStyle, mat2d)
         ImportPathToAvax = VB6.CopyArray(h)
         Exit Function
 err_:
@@ -389,7 +389,7 @@ err_:
     ''' where the one before ends. Each curve gets c_CircleSectors / 4 steps. Only Bezier_pt is
     ''' asked for.
     ''' </summary>
-    Private Function CulbeVertices(ByRef PolylineType As AvaxPolylineType, ByRef pxV() As Double, ByRef pyV() As Double, ByRef xV() As Double, ByRef yV() As Double, ByRef zV() As Double, ByRef mIndex As Integer) As Boolean
+    Private Function CubicBezierVertices(ByRef PolylineType As AvaxPolylineType, ByRef pxV() As Double, ByRef pyV() As Double, ByRef xV() As Double, ByRef yV() As Double, ByRef zV() As Double, ByRef mIndex As Integer) As Boolean
         Dim i, j, n As Integer
         Dim t As Double
         n = c_CircleSectors \ 4
@@ -403,13 +403,13 @@ err_:
                 yV(n * (j \ 3) + i + 1) = (1 - t) ^ 3 * pyV(j) + 3 * (1 - t) ^ 2 * t * pyV(j + 1) + 3 * (1 - t) * t ^ 2 * pyV(j + 2) + t ^ 3 * pyV(j + 3)
             Next
         Next
-        CulbeVertices = UBound(xV) > 1
+        CubicBezierVertices = UBound(xV) > 1
     End Function
 
     Private Sub GS_Lab_AddPath(ByRef iPoint As Integer, ByRef Px() As Double, ByRef Py() As Double, ByRef h() As Integer, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Double, ByVal iStyle As Short, ByRef mat2d(,) As Double)
         Dim i As Integer
-        Dim dblWidth As Double = 100
-        Dim fClose As Integer
+        Dim OpacityPercentage As Double = 100
+        Dim FillPattern As Integer
 
         If iPoint > 0 Then
 
@@ -424,7 +424,7 @@ err_:
             Next
 
             ReDim Preserve h(UBound(h) + 1)
-            h(UBound(h)) = ImportShapeToAvax(Px, Py, FillRGB, fClose, StrokeRGB, StrokeWidth, iStyle, dblWidth, mat2d)
+            h(UBound(h)) = ImportShapeToAvax(Px, Py, FillRGB, FillPattern, StrokeRGB, StrokeWidth, iStyle, OpacityPercentage, mat2d)
 
 
             ' iPoint and the arrays are ByRef, so this resets the caller's point count and buffers
@@ -444,9 +444,7 @@ err_:
         If i = 1 Then
             i2 = InStr(i + 1, sString.ToLower, ")")
             If i2 Then
-                Dim aa As String
-                aa = Mid(sString, i + Len("url(#"), i2 - (i + Len("url(#")))
-                GetFillPatternId = PatternExist(aa)
+                GetFillPatternId = PatternExist(Mid(sString, i + Len("url(#"), i2 - (i + Len("url(#"))))
 
             End If
         End If
@@ -585,7 +583,7 @@ err_:
                 Else
                     FontSize = SVGValY(s)
                     ' Non-pt sizes are divided by 0.9, so 9 becomes 10.
-                    FontSize = FontSize / 0.9!
+                    FontSize = FontSize / SVGTextHeightFactor
                 End If
 
 
@@ -715,7 +713,7 @@ err_:
 
         Next
         ' At 255 styles no new style is added, and the result is 0.
-        If iLineStyle = 255 Then Exit Function
+        If iLineStyle = c_MaxAvaxLineStyles Then Exit Function
 
         For i = 1 To iLineStyle
             Item = sLineStyle(i)

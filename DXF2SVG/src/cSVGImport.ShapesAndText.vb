@@ -115,12 +115,12 @@ GetBound:
 		Dim lForeColor As Integer
 		Dim lTypeFill As Integer
 		Dim lMaxVertices As Integer
-		Dim xShape() As Double
+		Dim zShape() As Double
 		Dim yShape() As Double
 		Dim ShapeMat(,) As Double
 		Dim Closed As Boolean
 
-		ReDim xShape(UboundDblX(xp))
+		ReDim zShape(UboundDblX(xp))
 		FillPattern = Nothing
 
 		iLayer = m_iLayer
@@ -134,7 +134,7 @@ GetBound:
 		If StrokeRGB = -1 Then StrokeRGB = 0
 		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
 		'Add the line
-		ImportPolylineToAvax = Add_PolyLine(xp, yp, xShape, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
+		ImportPolylineToAvax = Add_PolyLine(xp, yp, zShape, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
 		MainExplodeStr()
 	End Function
 
@@ -157,12 +157,12 @@ GetBound:
 		Dim lTypeFill As Integer
 		Dim lMaxVertices As Integer
 
-		Dim xShape() As Double 'Vertices
-		ReDim xShape(UboundDblX(xp)) 'save the vertices here
+		Dim zShape() As Double 'Vertices
+		ReDim zShape(UboundDblX(xp)) 'save the vertices here
 		'Filling Flags
-		Dim shapeFill As Boolean 'fill color
+		Dim fNoFill As Boolean 'fill color
 		If FillRGB = -1 Then
-			shapeFill = True
+			fNoFill = True
 		ElseIf OpacityPercentage <> 100 Then
 			FillPatt.iInForeColor = NearestPaletteIndexColor(FillRGB)
 		Else
@@ -172,16 +172,16 @@ GetBound:
 		Dim ShapeFlags As Integer
 
 		'added check for shape flag
-		Dim shapeOutline As Boolean 'StrokeColor
+		Dim fBorderOff As Boolean 'StrokeColor
 		' The outline flag is set when there is no stroke or the opacity is not 100.
-		If StrokeRGB = -1 Or OpacityPercentage <> 100 Then shapeOutline = True
+		If StrokeRGB = -1 Or OpacityPercentage <> 100 Then fBorderOff = True
 
 		'added check for pattern flag
 		Dim patternPresent As Boolean
 		Dim patternScaled As Boolean
 		Dim FillPattNoScale As Boolean
 
-		FillPatt.lFlags = CreatePatternFlags(patternPresent, patternScaled, FillPattNoScale, shapeOutline, shapeFill)
+		FillPatt.lFlags = CreatePatternFlags(patternPresent, patternScaled, FillPattNoScale, fBorderOff, fNoFill)
 
 		iLayer = m_iLayer
 		If m_InitUnit = "px" Then
@@ -192,24 +192,24 @@ GetBound:
 		End If
 		' An equal stroke and fill colour selects fill type 0 (solid). Only then is the opacity
 		' encoded into the pattern string, so 50 gives "<OpacityPercent50>".
-		If StrokeRGB = FillRGB Then FillPatt.iType = 0
+		If StrokeRGB = FillRGB Then FillPatt.iType = AvaxFillType.Solid_f
 		If iStrokeWidth <= 0 Or iStrokeWidth > 255 Then iStrokeWidth = 1
 		If StrokeRGB = -1 Then StrokeRGB = 0
 		iStrokeColor = NearestPaletteIndexColor(StrokeRGB)
 		' ExtractOff is True only while Add_Shape runs, and it is cleared before MainExplodeStr.
 		ExtractOff = True
-		If FillPatt.iType = 0 Then
+		If FillPatt.iType = AvaxFillType.Solid_f Then
 			If OpacityPercentage <> 100 Then 'Support for opacity percentage for solids
 				FillPatt.sPattern = "<OpacityPercent" & Trim(Str(OpacityPercentage)) & ">"
 			End If
 		End If
 		' A non-zero pattern number replaces any opacity string with the hatch from sPatterns and
-		' switches the type to 10. The number must be a valid index into sPatterns.
+		' switches the type to PatSVG_f. The number must be a valid index into sPatterns.
 		If FillPattern <> 0 Then
-			FillPatt.iType = 10
+			FillPatt.iType = AvaxFillType.PatSVG_f
 			FillPatt.sPattern = sPatterns(FillPattern)
 		End If
-		ImportShapeToAvax = Add_Shape(xp, yp, xShape, FillPatt, sProp, iStrokeColor, iStrokeWidth, iStyle, iLayer, AvaxShapeType.Any_s, mat2d)
+		ImportShapeToAvax = Add_Shape(xp, yp, zShape, FillPatt, sProp, iStrokeColor, iStrokeWidth, iStyle, iLayer, AvaxShapeType.Any_s, mat2d)
 		ExtractOff = False
 		MainExplodeStr()
 	End Function
@@ -224,14 +224,14 @@ GetBound:
 		Dim iStrokeWidth As Short
 		Dim iLayer As Short
 		'Font variables
-		Dim fBold_B As Boolean
-		Dim fItalic_B As Boolean
-		Dim fUnderline_B As Boolean
-		Dim fStrikeOut_B As Boolean
+		Dim fSavedBold As Boolean
+		Dim fSavedItalic As Boolean
+		Dim fSavedUnderline As Boolean
+		Dim fSavedStrikeOut As Boolean
 		Dim lSavedCharset As Integer
 		Dim iSavedFontNumber As Short
-		Dim FontNumber_B As Short
-		Dim lStyle As Short
+		Dim iFontNumber As Short
+		Dim nDone As Short
 		Dim TextSizeH As Double
 		Dim TextSizeW As Double
 		Dim lHeight As Double
@@ -241,18 +241,18 @@ GetBound:
 		sText = RTrim(sText)
 		X = ToAvaxX(X) : Y = ToAvaxY(Y)
 		If TextFontNumber = 0 Then
-			FontNumber_B = m_iFontNumber
+			iFontNumber = m_iFontNumber
 		Else
-			FontNumber_B = TextFontNumber
+			iFontNumber = TextFontNumber
 		End If
-		ScaleH = 0.3F
+		ScaleH = c_TextInitHeight
 		If ScaleH <= 0 Then ScaleH = 0.3
 		' Heights are divided by ScaleH (0.3), so a height of 3 becomes 10.
 		lHeight = sHeight / ScaleH
 		' lCharSet is ByRef, so the caller's charset is overwritten with -1.
 		lCharSet = -1
 		' A font number of 0 takes the class default, and anything outside 1..255 becomes font 1.
-		If FontNumber_B <= 0 Or FontNumber_B > 255 Then FontNumber_B = 1
+		If iFontNumber <= 0 Or iFontNumber > 255 Then iFontNumber = 1
 		Replacement(sText, vbCrLf, vbCr)
 		iLayer = m_iLayer
 		If m_InitUnit = "px" Then
@@ -270,34 +270,34 @@ GetBound:
 		ReDim TRANSFMat_Renamed(3, 3)
 		oMath1.MATidn(TRANSFMat_Renamed)
 		If sAngle <> 0 Then
-			lStyle = 0
-			oMath1.Rot2dMat(sAngle, X, Y, lStyle, TRANSFMat_Renamed)
+			nDone = 0
+			oMath1.Rot2dMat(sAngle, X, Y, nDone, TRANSFMat_Renamed)
 			iRotFlags = 1
 		End If
 		If lHeight <= 0 Then lHeight = 1
 		TextSizeH = lHeight : TextSizeW = lHeight
-		If FontNumber_B = 0 Then FontNumber_B = 1
+		If iFontNumber = 0 Then iFontNumber = 1
 		'Save the current font settings
 		iSavedFontNumber = FontNumber
-		fBold_B = FontBold
-		fItalic_B = FontItalic
-		fUnderline_B = FontUnderline
-		fStrikeOut_B = FontStrikethrough
+		fSavedBold = FontBold
+		fSavedItalic = FontItalic
+		fSavedUnderline = FontUnderline
+		fSavedStrikeOut = FontStrikethrough
 		lSavedCharset = FontCharset
 		FontBold = fBold
 		FontItalic = fItalic
 		FontUnderline = fUnderline
 		FontStrikethrough = fStrikeOut
 		FontCharset = lCharSet
-		FontNumber = FontNumber_B
+		FontNumber = iFontNumber
 		'Add the text
-		ImportTextToAvax = Add_Text(sText, X, Y, _elevation, TextSizeH, TextSizeW, iRotFlags, TRANSFMat_Renamed, FontNumber_B, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
+		ImportTextToAvax = Add_Text(sText, X, Y, _elevation, TextSizeH, TextSizeW, iRotFlags, TRANSFMat_Renamed, iFontNumber, iStrokeColor, iStrokeWidth, iStyle, iLayer, sProp, mat2d)
 		MainExplodeStr()
 		'Restore the font settings
-		FontBold = fBold_B
-		FontItalic = fItalic_B
-		FontUnderline = fUnderline_B
-		FontStrikethrough = fStrikeOut_B
+		FontBold = fSavedBold
+		FontItalic = fSavedItalic
+		FontUnderline = fSavedUnderline
+		FontStrikethrough = fSavedStrikeOut
 		FontCharset = lSavedCharset
 		FontNumber = iSavedFontNumber
 	End Function
@@ -305,21 +305,21 @@ GetBound:
 	Private Function ImportDocumentToAvax(ByVal xmlItem As XmlElement, ByVal x As Double, ByVal y As Double, ByVal sFontHeight As Double, ByVal sAngle As Double, ByVal FillRGB As Integer, ByVal StrokeWidth As Double, ByRef fBold As Boolean, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikethrough As Boolean, ByRef TextFontNumber As Short, ByVal preserveWhiteSpaces As Boolean, ByRef mat2d(,) As Double) As Integer
 		'Imports a (possibly formatted) text
 		Dim iRotFlags As Short
-		Dim iFillType As Short
+		Dim iFillColor As Short
 		Dim iStrokeColor As Short
 		Dim iStrokeWidth As Short
 		Dim iLayer As Short
 		Dim sTextH As String
-		Dim sTxtHeight As String
+		Dim sAttrValue As String
 		Dim TextWidth As Double
 		Dim TextSizeW As Double
-		Dim sFlags As Short
-		Dim FontNumber_C As Short
-		Dim lStrokeRGB As Integer
-		Dim lStyle As Short
+		Dim iStyle As Short
+		Dim iSpanFont As Short
+		Dim lFillPattern As Integer
+		Dim nDone As Short
 		Dim TextSizeH As Double
 		Dim AscentText As Double
-		Dim lHeight As Integer = 0
+		Dim zOrder As Integer = 0
 		Dim ScaleH As Double
 		Dim AfterHeight As Double
 		Dim dAscent As Double
@@ -336,9 +336,9 @@ GetBound:
 		Dim spanY As Double
 		Dim firstspanx As Double
 		Dim firstspany As Double
-		Dim firstspanx1 As Boolean
-		Dim firstspany2 As Boolean
-		Dim firstspany3 As Double
+		Dim fFirstSpanXSet As Boolean
+		Dim fFirstSpanYSet As Boolean
+		Dim firstspanAscent As Double
 		Dim curBaselineY As Double
 		Dim bBoldShadow As Boolean
 		Dim bItalicShadow As Boolean
@@ -349,10 +349,10 @@ GetBound:
 		Dim bItalicSet As Boolean
 		Dim bUnderlineSet As Boolean
 		Dim bStrikethroughSet As Boolean
-		Dim string2 As String
-		Dim TextName As String
+		Dim sSpanStyle As String
+		Dim sBaselineShift As String
 
-		ScaleH = 0.3F
+		ScaleH = c_TextInitHeight
 		If ScaleH <= 0 Then ScaleH = 0.3
 		TextWidth = m_ViewBoxWidth
 		iLayer = m_iLayer
@@ -369,11 +369,11 @@ GetBound:
 		ReDim TRANSFMat_Renamed(3, 3)
 		oMath1.MATidn(TRANSFMat_Renamed)
 		If sAngle <> 0 Then
-			lStyle = 0
+			nDone = 0
 			' The rotation pivot is x, y as passed in, because the conversion to drawing
 			' coordinates happens afterwards. Moving the conversion above this line would change
 			' the pivot.
-			oMath1.Rot2dMat(sAngle, x, y, lStyle, TRANSFMat_Renamed)
+			oMath1.Rot2dMat(sAngle, x, y, nDone, TRANSFMat_Renamed)
 			iRotFlags = 1
 		End If
 		If TextFontNumber <= 0 Or TextFontNumber > 255 Then TextFontNumber = 1 'Regular font
@@ -399,14 +399,14 @@ GetBound:
 		' for the leftmost column and the lowest baseline
 		firstspanx = x
 		firstspany = 0
-		firstspanx1 = True
-		firstspany2 = True
+		fFirstSpanXSet = True
+		fFirstSpanYSet = True
 
-		iFillType = NearestPaletteIndexColor(FillRGB)
+		iFillColor = NearestPaletteIndexColor(FillRGB)
 		sFinalDocumentItem = sFinalDocumentItem & "<c" & CStr(iStrokeColor) & ">"
 
 		' First pass, over tspans with non-empty text only. It finds the leftmost x, which the
-		' second pass uses as the origin for the "<x…>" offsets. firstspanx1 is always True here,
+		' second pass uses as the origin for the "<x…>" offsets. fFirstSpanXSet is always True here,
 		' so only the comparison decides.
 		For lCount = 0 To xmlItem.ChildNodes.Count - 1
 			If (xmlItem.ChildNodes(lCount).NodeType = XmlNodeType.Text) Then
@@ -423,16 +423,16 @@ GetBound:
 					If oItem.GetAttribute("x") <> Nothing Then
 						spanX = ToAvaxX(SVGValX(oItem.GetAttribute("x")))
 						'is this leftmost column?
-						If ((firstspanx >= spanX) Or (firstspanx1 = False)) Then
-							firstspanx1 = True
+						If ((firstspanx >= spanX) Or (fFirstSpanXSet = False)) Then
+							fFirstSpanXSet = True
 							firstspanx = spanX
 						End If
 					End If
 					If oItem.GetAttribute("y") <> Nothing Then
 						spanY = -ToAvaxY(SVGValY(oItem.GetAttribute("y")))
 						'new line?
-						If ((firstspany > spanY) Or (firstspany2 = False)) Then
-							firstspany2 = True
+						If ((firstspany > spanY) Or (fFirstSpanYSet = False)) Then
+							fFirstSpanYSet = True
 							firstspany = spanY
 						End If
 					End If
@@ -440,7 +440,7 @@ GetBound:
 			End If
 		Next lCount
 
-		firstspany2 = False
+		fFirstSpanYSet = False
 		For lCount = 0 To xmlItem.ChildNodes.Count - 1
 			sNoFormatText = Nothing
 			If (xmlItem.ChildNodes(lCount).NodeType = XmlNodeType.Text) Then
@@ -458,52 +458,52 @@ GetBound:
 				Replacement(sDocument, ">", ">>")
 				If (sDocument <> Nothing And UCase(oItem.Name) = "TSPAN") Then
 					Replacement(sDocument, vbCrLf, vbCr)
-					string2 = oItem.GetAttribute("style")
+					sSpanStyle = oItem.GetAttribute("style")
 					' A tspan with no style attribute gets one built from its presentation
 					' attributes. For example, fill="red" font-size="12" becomes
 					' style="fill:red;font-size:12", with the last semicolon dropped, so that
 					' GetStyle can parse both forms the same way.
-					If (Len(string2) = 0) Then
+					If (Len(sSpanStyle) = 0) Then
 						' Directly extract all important attributes in <tspan>
-						sTxtHeight = oItem.GetAttribute("fill")
-						If (sTxtHeight = Nothing) = False Then
-							string2 &= "fill:" & sTxtHeight & ";"
+						sAttrValue = oItem.GetAttribute("fill")
+						If (sAttrValue = Nothing) = False Then
+							sSpanStyle &= "fill:" & sAttrValue & ";"
 						End If
-						sTxtHeight = oItem.GetAttribute("font-size")
-						If (sTxtHeight = Nothing) = False Then
-							string2 &= "font-size:" & sTxtHeight & ";"
+						sAttrValue = oItem.GetAttribute("font-size")
+						If (sAttrValue = Nothing) = False Then
+							sSpanStyle &= "font-size:" & sAttrValue & ";"
 						End If
-						sTxtHeight = oItem.GetAttribute("font-weight")
-						If (sTxtHeight = Nothing) = False Then
-							string2 &= "font-weight:" & sTxtHeight & ";"
+						sAttrValue = oItem.GetAttribute("font-weight")
+						If (sAttrValue = Nothing) = False Then
+							sSpanStyle &= "font-weight:" & sAttrValue & ";"
 						End If
-						sTxtHeight = oItem.GetAttribute("font-style")
-						If (sTxtHeight = Nothing) = False Then
-							string2 &= "font-style:" & sTxtHeight & ";"
+						sAttrValue = oItem.GetAttribute("font-style")
+						If (sAttrValue = Nothing) = False Then
+							sSpanStyle &= "font-style:" & sAttrValue & ";"
 						End If
-						sTxtHeight = oItem.GetAttribute("font-family")
-						If (sTxtHeight = Nothing) = False Then
+						sAttrValue = oItem.GetAttribute("font-family")
+						If (sAttrValue = Nothing) = False Then
 							' A font-family taken from an attribute stays in sFontFamilyList for
 							' the following spans that name none.
-							sFontFamilyList = sTxtHeight
-							string2 &= "font-family:" & sTxtHeight & ";"
+							sFontFamilyList = sAttrValue
+							sSpanStyle &= "font-family:" & sAttrValue & ";"
 						End If
-						sTxtHeight = oItem.GetAttribute("text-decoration")
-						If (sTxtHeight = Nothing) = False Then
-							string2 &= "text-decoration:" & sTxtHeight & ";"
+						sAttrValue = oItem.GetAttribute("text-decoration")
+						If (sAttrValue = Nothing) = False Then
+							sSpanStyle &= "text-decoration:" & sAttrValue & ";"
 						End If
 
-						If string2 <> Nothing Then
-							string2 = "style=""" & Left(string2, Len(string2) - 1) & """"
+						If sSpanStyle <> Nothing Then
+							sSpanStyle = "style=""" & Left(sSpanStyle, Len(sSpanStyle) - 1) & """"
 						End If
 					End If
-					TextName = oItem.GetAttribute("baseline-shift")
-					If (Len(string2) <> 0) Then
+					sBaselineShift = oItem.GetAttribute("baseline-shift")
+					If (Len(sSpanStyle) <> 0) Then
 						' GetStyle overwrites FillRGB and the ByRef style flags for each span. The
 						' flags are put back from the shadow copies at the end, so the caller gets
 						' its values back unchanged.
-						GetStyle(string2, FillRGB, lStrokeRGB, 0, 0, AfterHeight, fBold, fItalic, fUnderline, fStrikethrough, FontNumber_C, bBoldSet, bItalicSet, bUnderlineSet, bStrikethroughSet, True)
-						GetFontName(FontNumber_C, sFontFamilyList, 0)
+						GetStyle(sSpanStyle, FillRGB, lFillPattern, 0, 0, AfterHeight, fBold, fItalic, fUnderline, fStrikethrough, iSpanFont, bBoldSet, bItalicSet, bUnderlineSet, bStrikethroughSet, True)
+						GetFontName(iSpanFont, sFontFamilyList, 0)
 					End If
 					dDeltaX = SVGValX(oItem.GetAttribute("dx"))
 					' A non-zero dx takes precedence, and then any x on the span is ignored. An x
@@ -527,9 +527,9 @@ GetBound:
 						If oItem.GetAttribute("y") <> Nothing Then
 							spanY = ToAvaxY(SVGValY(oItem.GetAttribute("y")))
 							dAscent = TextAscent(sFontFamilyList, AfterHeight, fBold, fItalic, fUnderline, fStrikethrough)
-							If (firstspany2 = False) Then
-								firstspany3 = dAscent
-								firstspany2 = True
+							If (fFirstSpanYSet = False) Then
+								firstspanAscent = dAscent
+								fFirstSpanYSet = True
 							End If
 							' With no dy, the shift is the distance from the current baseline to
 							' the span's y, less the font ascent. For example, baseline 100, span
@@ -542,15 +542,15 @@ GetBound:
 					sFinalDocumentItem = sFinalDocumentItem & "<dy" & Trim(Str(dDeltaY)) & ">"
 
 					'Apply text properties
-					If (Len(string2) <> 0) Then
+					If (Len(sSpanStyle) <> 0) Then
 						'color change?
 						If (FillRGB > -1) Then
 							' sNoFormatText collects the tags that undo this span's formatting,
 							' and it is appended after the span text. For example, a bold span
 							' inside non-bold text becomes "<b>text</b>", so the next span starts
 							' from the base format again. The colour is reset to the base fill
-							' index iFillType.
-							sNoFormatText = sNoFormatText & "<c" & CStr(iFillType) & ">"
+							' index iFillColor.
+							sNoFormatText = sNoFormatText & "<c" & CStr(iFillColor) & ">"
 							iStrokeColor = NearestPaletteIndexColor(FillRGB)
 							sFinalDocumentItem = sFinalDocumentItem & "<c" & CStr(iStrokeColor) & ">"
 						End If
@@ -592,12 +592,12 @@ GetBound:
 						End If
 						' An out-of-range font number falls back to the base font, so no "<f…>"
 						' tag is written for it.
-						If (FontNumber_C <= 0 Or FontNumber_C > 255) Then FontNumber_C = TextFontNumber
+						If (iSpanFont <= 0 Or iSpanFont > 255) Then iSpanFont = TextFontNumber
 
 						'font change?
-						If (FontNumber_C <> TextFontNumber) Then
+						If (iSpanFont <> TextFontNumber) Then
 							' change to new font for just this item
-							sFinalDocumentItem = sFinalDocumentItem & "<f" & CStr(FontNumber_C) & ">"
+							sFinalDocumentItem = sFinalDocumentItem & "<f" & CStr(iSpanFont) & ">"
 							' change back to original font
 							sNoFormatText = sNoFormatText & "<f" & CStr(TextFontNumber) & ">"
 						End If
@@ -619,10 +619,10 @@ GetBound:
 						End If
 					End If
 					'is it a super or sub part of the text?
-					If (TextName <> Nothing) Then
+					If (sBaselineShift <> Nothing) Then
 						' Only "super" and "sub" are honoured. Both are undone after the span with
 						' "<baseline>", and any other baseline-shift value is ignored.
-						Select Case LCase(TextName)
+						Select Case LCase(sBaselineShift)
 							Case "super"
 								sFinalDocumentItem = sFinalDocumentItem & "<super>"
 								sNoFormatText = sNoFormatText & "<baseline>"
@@ -635,7 +635,7 @@ GetBound:
 				End If
 			End If
 		Next lCount
-		sFlags = 0
+		iStyle = 0
 		sFontHeight = sFontHeight / ScaleH
 		If iRotFlags = 1 Then
 			' The angle is recovered from the matrix only when a rotation was built; otherwise it
@@ -645,7 +645,7 @@ GetBound:
 			sAngle = 0
 		End If
 		TextSizeW = 0
-		ImportDocumentToAvax = Add_ShapeDocument(sFinalDocumentItem, firstspanx, y, _elevation, TextSizeW, sFontHeight, sAngle, sProp, TextFontNumber, iFillType, iStrokeWidth, sFlags, iLayer, lHeight, mat2d)
+		ImportDocumentToAvax = Add_ShapeDocument(sFinalDocumentItem, firstspanx, y, _elevation, TextSizeW, sFontHeight, sAngle, sProp, TextFontNumber, iFillColor, iStrokeWidth, iStyle, iLayer, zOrder, mat2d)
 		MainExplodeStr()
 
 		'restore saved flag values
@@ -702,8 +702,8 @@ GetBound:
 		Dim Miny As Double
 		Dim Maxxt As Double
 		Dim Minxt As Double
-		Dim Maxyt As Double
 		Dim Minyt As Double
+		Dim Maxyt As Double
 		Dim ExtensionLength As Double
 		Dim ExtensionStart As Double
 		Dim ExtensionEnd As Double
@@ -716,15 +716,15 @@ GetBound:
 		' less two widths of "a". For example, 3 - 2×1 gives 1 per blank. Text without such blanks
 		' gets 1.5 widths of "." added instead.
 		If Len(sText) > Len(Trim(sText)) Then
-			GetTextBorder("a a", Minxt, Maxyt, Maxxt, Minyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+			GetTextBorder("a a", Minxt, Minyt, Maxxt, Maxyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
 
-			GetTextBorder("a", ExtensionStart, Maxyt, ExtensionEnd, Minyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+			GetTextBorder("a", ExtensionStart, Minyt, ExtensionEnd, Maxyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
 			ExtensionLength = Maxxt - Minxt - 2 * (ExtensionEnd - ExtensionStart)
 			BlankCharsNumber = CShort(Len(sText) - Len(Trim(sText)))
 			Width = Width + BlankCharsNumber * ExtensionLength
 		Else
 
-			GetTextBorder(".", Minxt, Maxyt, Maxxt, Minyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
+			GetTextBorder(".", Minxt, Minyt, Maxxt, Maxyt, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut)
 			Width = Width + 1.5 * (Maxxt - Minxt)
 		End If
 	End Sub
@@ -782,8 +782,8 @@ GetBound:
 		Dim iUline As Integer
 		Dim ilnthru As Integer
 		Dim iOutline As Integer
-		Dim lFNum As Integer
-		Dim sStyle As Integer
+		Dim lWeight As Integer
+		Dim iFontStyle As Integer
 		Dim i As Integer
 
 		' check for a carriage return at the end of the text
@@ -798,13 +798,13 @@ GetBound:
 		If fItalic Then iSlant = 1 Else iSlant = 0
 		If fUnderline Then iUline = 1 Else iUline = 0
 		If fStrikethrough Then ilnthru = 1 Else ilnthru = 0
-		sStyle = 1
-		If (sStyle < 0 Or sStyle > 2) Then sStyle = 1
+		iFontStyle = 1
+		If (iFontStyle < 0 Or iFontStyle > 2) Then iFontStyle = 1
 		iOutline = 0
 		If (fBold = True) Then
-			lFNum = 800
+			lWeight = c_BoldText
 		Else
-			lFNum = 600
+			lWeight = c_NormalText
 		End If
 		' Heights and coordinates use a fixed-point scale of 10000, and the loop below divides by
 		' the same factor.
@@ -848,7 +848,7 @@ GetBound:
 		Dim iMaterial As Short
 		Dim xShape() As Double
 		Dim yShape() As Double
-		Dim ShapeMat() As Double
+		Dim zShape() As Double
 		Dim FillPattern As Integer
 		Dim FillPatt As AvaxFill_t
 		Dim NumArcSegments As Integer
@@ -881,7 +881,7 @@ GetBound:
 				If NumArcSegments < c_MinCircleSectors Then NumArcSegments = c_MinCircleSectors
 				If NumArcSegments > c_MaxCircleSectors Then NumArcSegments = c_MaxCircleSectors
 			End If
-			If oMath1.GetCircleVertices(x1, y1, r1, NumArcSegments, xShape, yShape, ShapeMat) Then
+			If oMath1.GetCircleVertices(x1, y1, r1, NumArcSegments, xShape, yShape, zShape) Then
 				' A StrokeRGB of -1 reaches the shape import as "no stroke".
 				ImportCircleToAvax = ImportShapeToAvax(xShape, yShape, FillRGB, FillPattern, StrokeRGB, StrokeWidth, iStyle, OpacityPercent, mat2d)
 			End If

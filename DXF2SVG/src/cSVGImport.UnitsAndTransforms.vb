@@ -81,7 +81,7 @@ Partial Friend Class cSVGImport
 
         ' The palette grows only while it holds fewer than 255 entries. After that, colours are
         ' approximated.
-        If PalCnt < 255 Then
+        If PalCnt < c_MaxAvaxColors Then
             ReDim Preserve PalColors(PalCnt)
             PalColors(PalCnt) = RGBColor
             If SetPalette(PalColors) Then
@@ -270,12 +270,12 @@ Partial Friend Class cSVGImport
         Dim ArgList() As String = Nothing
         On Error GoTo ErrHndl
         Dim sep As String
-        Dim nTransCnt As Integer
+        Dim nArgs As Integer
 
         Dim nOffsetX As Double
         Dim nOffsetY As Double
         Dim mat2d_1(3, 3) As Double
-        Dim nPosCnt As Short
+        Dim nDone As Short
         Dim nCharPos As Integer
 
         Dim dbSx As Double
@@ -323,9 +323,9 @@ ScanAgain:
                                 nOffsetX = ToAvaxX(SVGValX((ArgList(1))))
                                 nOffsetY = ToAvaxY(SVGValY((ArgList(2))))
                                 oMath1.MATidn(mat2d_1)
-                                oMath1.Move2dMat(nOffsetX, nOffsetY, nPosCnt, mat2d_1)
-                                oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
-                                oMath1.MATputRes(mat2d, nPosCnt)
+                                oMath1.Move2dMat(nOffsetX, nOffsetY, nDone, mat2d_1)
+                                oMath1.MATmul(mat2d_1, mat2d, nDone)
+                                oMath1.MATputRes(mat2d, nDone)
                                 AnalyzeTransform = True
                             End If
 
@@ -361,17 +361,17 @@ ScanAgain:
                             Replacement(sArg, "  ", " ")
                             ' The SVG angle is negated before use. rotate(a cx cy) turns about
                             ' (cx, cy), rotate(a) about the origin.
-                            nTransCnt = GetToken(sArg, ArgList, sep)
+                            nArgs = GetToken(sArg, ArgList, sep)
                             dbAngle = -Val(ArgList(1))
                             x = 0
                             y = 0
-                            If nTransCnt = 3 Then x = ToAvaxX(SVGValX(ArgList(2))) : y = ToAvaxY(SVGValY(ArgList(3)))
+                            If nArgs = 3 Then x = ToAvaxX(SVGValX(ArgList(2))) : y = ToAvaxY(SVGValY(ArgList(3)))
                             oMath1.MATidn(mat2d_1)
-                            oMath1.Rot2dMat(dbAngle, x, y, nPosCnt, mat2d_1)
+                            oMath1.Rot2dMat(dbAngle, x, y, nDone, mat2d_1)
                             ' Like every transform here, the new matrix goes before mat2d, so the
                             ' transforms of a list apply right to left, as in SVG.
-                            oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
-                            oMath1.MATputRes(mat2d, nPosCnt)
+                            oMath1.MATmul(mat2d_1, mat2d, nDone)
+                            oMath1.MATputRes(mat2d, nDone)
                             AnalyzeTransform = True
 
                             If hEnd < Len(sTransform) Then
@@ -401,11 +401,11 @@ ScanAgain:
                             Replacement(sArg, " ,", ",")
                             Replacement(sArg, "  ", " ")
                             Replacement(sArg, ",", sep)
-                            nTransCnt = GetToken(sArg, ArgList, sep)
-                            If nTransCnt = 2 Then
+                            nArgs = GetToken(sArg, ArgList, sep)
+                            If nArgs = 2 Then
                                 dbSx = Val(ArgList(1))
                                 dbSy = Val(ArgList(2))
-                            ElseIf nTransCnt = 1 Then
+                            ElseIf nArgs = 1 Then
                                 dbSx = Val(ArgList(1))
                                 dbSy = dbSx
                             End If
@@ -423,9 +423,9 @@ ScanAgain:
                                 x = 0
                                 y = 0
                                 oMath1.MATidn(mat2d_1)
-                                oMath1.Scale2dMat(dbSx, dbSy, x, y, nPosCnt, mat2d_1)
-                                oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
-                                oMath1.MATputRes(mat2d, nPosCnt)
+                                oMath1.Scale2dMat(dbSx, dbSy, x, y, nDone, mat2d_1)
+                                oMath1.MATmul(mat2d_1, mat2d, nDone)
+                                oMath1.MATputRes(mat2d, nDone)
                                 AnalyzeTransform = True
                             End If
 
@@ -457,8 +457,8 @@ ScanAgain:
                             ' skewX writes the tangent of the negated angle into (2, 1). skewY
                             ' uses (1, 2).
                             mat2d_1(2, 1) = oMath1.FnTan(dbSkewX)
-                            oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
-                            oMath1.MATputRes(mat2d, nPosCnt)
+                            oMath1.MATmul(mat2d_1, mat2d, nDone)
+                            oMath1.MATputRes(mat2d, nDone)
                             AnalyzeTransform = True
 
                             If hEnd < Len(sTransform) Then
@@ -487,8 +487,8 @@ ScanAgain:
                             dbSkewY = -Val(sArg)
                             oMath1.MATidn(mat2d_1)
                             mat2d_1(1, 2) = oMath1.FnTan(dbSkewY)
-                            oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
-                            oMath1.MATputRes(mat2d, nPosCnt)
+                            oMath1.MATmul(mat2d_1, mat2d, nDone)
+                            oMath1.MATputRes(mat2d, nDone)
                             AnalyzeTransform = True
 
                             If hEnd < Len(sTransform) Then
@@ -529,8 +529,8 @@ ScanAgain:
                                 mat2d_1(2, 2) = Val(ArgList(4))
                                 mat2d_1(3, 1) = ToAvaxX(Val(ArgList(5)))
                                 mat2d_1(3, 2) = ToAvaxY(Val(ArgList(6)))
-                                oMath1.MATmul(mat2d_1, mat2d, nPosCnt)
-                                oMath1.MATputRes(mat2d, nPosCnt)
+                                oMath1.MATmul(mat2d_1, mat2d, nDone)
+                                oMath1.MATputRes(mat2d, nDone)
                                 AnalyzeTransform = True
                             End If
 
