@@ -127,12 +127,12 @@ Friend Class SvgWriter
         End If
 
         '** StrokeWidth
-        Dim i As Double = Math.Sqrt((VB6.PixelsToTwipsX(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width) / VB6.TwipsPerPixelX) ^ 2 + (VB6.PixelsToTwipsY(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height) / VB6.TwipsPerPixelY) ^ 2)
-        If i <> 0 Then
+        Dim dScreenDiagonal As Double = Math.Sqrt((VB6.PixelsToTwipsX(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width) / VB6.TwipsPerPixelX) ^ 2 + (VB6.PixelsToTwipsY(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height) / VB6.TwipsPerPixelY) ^ 2)
+        If dScreenDiagonal <> 0 Then
             If m_ViewBoxXmax - m_ViewBoxXmin > m_ViewBoxYmax - m_ViewBoxYmin Then
-                m_StrokeWidth = 1.5 * (m_ViewBoxXmax - m_ViewBoxXmin) / i
+                m_StrokeWidth = 1.5 * (m_ViewBoxXmax - m_ViewBoxXmin) / dScreenDiagonal
             Else
-                m_StrokeWidth = 1.5 * (m_ViewBoxYmax - m_ViewBoxYmin) / i
+                m_StrokeWidth = 1.5 * (m_ViewBoxYmax - m_ViewBoxYmin) / dScreenDiagonal
             End If
         Else
             ' Fallback width in view box units when no screen size is available.
@@ -161,13 +161,13 @@ Friend Class SvgWriter
         On Error GoTo ErrOpenSVG
 
         '** Kopfzeile und Entities
-        Dim sVerion As String = "<?xml version='1.0' encoding='UTF-8' standalone='no'?>"
+        Dim sVersion As String = "<?xml version='1.0' encoding='UTF-8' standalone='no'?>"
         ' sEntities is inserted verbatim after the DTD identifiers and before the closing '>'.
         ' Pass "" for no internal subset.
         Dim sDTD As String = "<!DOCTYPE svg PUBLIC " & "'-//W3C//DTD SVG 20001102 Stylable//EN'" & " 'http://www.w3.org/TR/2000/CR-SVG-20001102/DTD/svg-20001102.dtd'" & sEntities & " > "
-        Replacement(sVerion, "'", ControlChars.Quote)
+        Replacement(sVersion, "'", ControlChars.Quote)
         Replacement(sDTD, "'", ControlChars.Quote)
-        PrintLine(m_Fr, sVerion)
+        PrintLine(m_Fr, sVersion)
         PrintLine(m_Fr, m_Tab & sDTD)
 
         PrintLine(m_Fr, "<!-- Created by Weldelia-Software.DXF2SVG.DLL (Weldelia Software - https://weldelia-software.example/) -->")
@@ -565,11 +565,9 @@ ErrOpenSVG:
     ''' width per character. Example: "A" &amp; Chr(10) gives "41A".
     ''' </summary>
     Public Function StrToHex(ByRef Data As String) As String
-        Dim X As String
         Dim OutData As String = ""
         While Data.Length > 0
-            X = Hex(Asc(Data.Substring(0, 1).ToString))
-            OutData &= X
+            OutData &= Hex(Asc(Data.Substring(0, 1)))
             Data = Data.Substring(1, Data.Length - 1)
         End While
         Return OutData
@@ -1316,10 +1314,10 @@ Fehler:
         ' 64, green 128, blue 192.
         Dim b() As Byte
         b = BitConverter.GetBytes(RGB)
-        Alpha = CByte(b(3))
-        Red = CByte(b(0))
-        Green = CByte(b(1))
-        Blue = CByte(b(2))
+        Alpha = b(3)
+        Red = b(0)
+        Green = b(1)
+        Blue = b(2)
     End Function
 
     ''' <summary>
@@ -1328,155 +1326,155 @@ Fehler:
     ''' </summary>
     Public Function GetPalette(ByRef RGBColors() As Integer) As Integer
         Dim NoColors As Integer = 147
-        Dim ColorBREAK As Integer = 0
+        Dim iColor As Integer = 0
         ReDim RGBColors(NoColors)
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(240, 248, 255) 'aliceblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(250, 235, 215) 'antiquewhite
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 255, 255) 'aqua
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(127, 255, 212) 'aquamarine
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(240, 255, 255) 'azure
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(245, 245, 220) 'beige
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 228, 196) 'bisque
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 0, 0) 'black
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 235, 205) 'blanchedalmond
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 0, 255) 'blue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(138, 43, 226) 'blueviolet
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(165, 42, 42) 'brown
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(222, 184, 135) 'burlywood
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(95, 158, 160) 'cadetblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(127, 255, 0) 'chartreuse
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(210, 105, 30) 'chocolate
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 127, 80) 'coral
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(100, 149, 237) 'cornflowerblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 248, 220) 'cornsilk
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(220, 20, 60) 'crimson
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 255, 255) 'cyan
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 0, 139) 'darkblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 139, 139) 'darkcyan
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(184, 134, 11) 'darkgoldenrod
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(169, 169, 169) 'darkgray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 100, 0) 'darkgreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(169, 169, 169) 'darkgrey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(189, 183, 107) 'darkkhaki
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(139, 0, 139) 'darkmagenta
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(85, 107, 47) 'darkolivegreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 140, 0) 'darkorange
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(153, 50, 204) 'darkorchid
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(139, 0, 0) 'darkred
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(233, 150, 122) 'darksalmon
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(143, 188, 143) 'darkseagreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(72, 61, 139) 'darkslateblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(47, 79, 79) 'darkslategray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(47, 79, 79) 'darkslategrey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 206, 209) 'darkturquoise
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(148, 0, 211) 'darkviolet
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 20, 147) 'deeppink
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 191, 255) 'deepskyblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(105, 105, 105) 'dimgray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(105, 105, 105) 'dimgrey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(30, 144, 255) 'dodgerblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(178, 34, 34) 'firebrick
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 250, 240) 'floralwhite
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(34, 139, 34) 'forestgreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 0, 255) 'fuchsia
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(220, 220, 220) 'gainsboro
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(248, 248, 255) 'ghostwhite
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 215, 0) 'gold
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(218, 165, 32) 'goldenrod
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(128, 128, 128) 'gray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(128, 128, 128) 'grey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 128, 0) 'green
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(173, 255, 47) 'greenyellow
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(240, 255, 240) 'honeydew
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 105, 180) 'hotpink
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(205, 92, 92) 'indianred
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(75, 0, 130) 'indigo
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 255, 240) 'ivory
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(240, 230, 140) 'khaki
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(230, 230, 250) 'lavender
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 240, 245) 'lavenderblush
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(124, 252, 0) 'lawngreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 250, 205) 'lemonchiffon
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(173, 216, 230) 'lightblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(240, 128, 128) 'lightcoral
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(224, 255, 255) 'lightcyan
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(250, 250, 210) 'lightgoldenrodyellow
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(211, 211, 211) 'lightgray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(144, 238, 144) 'lightgreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(211, 211, 211) 'lightgrey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 182, 193) 'lightpink
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 160, 122) 'lightsalmon
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(32, 178, 170) 'lightseagreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(135, 206, 250) 'lightskyblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(119, 136, 153) 'lightslategray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(119, 136, 153) 'lightslategrey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(176, 196, 222) 'lightsteelblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 255, 224) 'lightyellow
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 255, 0) 'lime
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(50, 205, 50) 'limegreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(250, 240, 230) 'linen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 0, 255) 'magenta
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(128, 0, 0) 'maroon
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(102, 205, 170) 'mediumaquamarine
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 0, 205) 'mediumblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(186, 85, 211) 'mediumorchid
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(147, 112, 219) 'mediumpurple
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(60, 179, 113) 'mediumseagreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(123, 104, 238) 'mediumslateblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 250, 154) 'mediumspringgreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(72, 209, 204) 'mediumturquoise
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(199, 21, 133) 'mediumvioletred
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(25, 25, 112) 'midnightblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(245, 255, 250) 'mintcream
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 228, 225) 'mistyrose
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 228, 181) 'moccasin
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 222, 173) 'navajowhite
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 0, 128) 'navy
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(253, 245, 230) 'oldlace
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(128, 128, 0) 'olive
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(107, 142, 35) 'olivedrab
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 165, 0) 'orange
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 69, 0) 'orangered
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(218, 112, 214) 'orchid
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(238, 232, 170) 'palegoldenrod
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(152, 251, 152) 'palegreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(175, 238, 238) 'paleturquoise
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(219, 112, 147) 'palevioletred
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 239, 213) 'papayawhip
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 218, 185) 'peachpuff
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(205, 133, 63) 'peru
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 192, 203) 'pink
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(221, 160, 221) 'plum
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(176, 224, 230) 'powderblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(128, 0, 128) 'purple
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 0, 0) 'red
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(188, 143, 143) 'rosybrown
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(65, 105, 225) 'royalblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(139, 69, 19) 'saddlebrown
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(250, 128, 114) 'salmon
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(244, 164, 96) 'sandybrown
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(46, 139, 87) 'seagreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 245, 238) 'seashell
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(160, 82, 45) 'sienna
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(192, 192, 192) 'silver
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(135, 206, 235) 'skyblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(106, 90, 205) 'slateblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(112, 128, 144) 'slategray
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(112, 128, 144) 'slategrey
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 250, 250) 'snow
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 255, 127) 'springgreen
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(70, 130, 180) 'steelblue
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(210, 180, 140) 'tan
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(0, 128, 128) 'teal
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(216, 191, 216) 'thistle
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 99, 71) 'tomato
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(64, 224, 208) 'turquoise
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(238, 130, 238) 'violet
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(245, 222, 179) 'wheat
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 255, 255) 'white
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(245, 245, 245) 'whitesmoke
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(255, 255, 0) 'yellow
-        ColorBREAK = ColorBREAK + 1 : RGBColors(ColorBREAK) = RGB(154, 205, 50) 'yellowgreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(240, 248, 255) 'aliceblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(250, 235, 215) 'antiquewhite
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 255, 255) 'aqua
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(127, 255, 212) 'aquamarine
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(240, 255, 255) 'azure
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(245, 245, 220) 'beige
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 228, 196) 'bisque
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 0, 0) 'black
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 235, 205) 'blanchedalmond
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 0, 255) 'blue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(138, 43, 226) 'blueviolet
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(165, 42, 42) 'brown
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(222, 184, 135) 'burlywood
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(95, 158, 160) 'cadetblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(127, 255, 0) 'chartreuse
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(210, 105, 30) 'chocolate
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 127, 80) 'coral
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(100, 149, 237) 'cornflowerblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 248, 220) 'cornsilk
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(220, 20, 60) 'crimson
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 255, 255) 'cyan
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 0, 139) 'darkblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 139, 139) 'darkcyan
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(184, 134, 11) 'darkgoldenrod
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(169, 169, 169) 'darkgray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 100, 0) 'darkgreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(169, 169, 169) 'darkgrey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(189, 183, 107) 'darkkhaki
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(139, 0, 139) 'darkmagenta
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(85, 107, 47) 'darkolivegreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 140, 0) 'darkorange
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(153, 50, 204) 'darkorchid
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(139, 0, 0) 'darkred
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(233, 150, 122) 'darksalmon
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(143, 188, 143) 'darkseagreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(72, 61, 139) 'darkslateblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(47, 79, 79) 'darkslategray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(47, 79, 79) 'darkslategrey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 206, 209) 'darkturquoise
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(148, 0, 211) 'darkviolet
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 20, 147) 'deeppink
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 191, 255) 'deepskyblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(105, 105, 105) 'dimgray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(105, 105, 105) 'dimgrey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(30, 144, 255) 'dodgerblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(178, 34, 34) 'firebrick
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 250, 240) 'floralwhite
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(34, 139, 34) 'forestgreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 0, 255) 'fuchsia
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(220, 220, 220) 'gainsboro
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(248, 248, 255) 'ghostwhite
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 215, 0) 'gold
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(218, 165, 32) 'goldenrod
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(128, 128, 128) 'gray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(128, 128, 128) 'grey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 128, 0) 'green
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(173, 255, 47) 'greenyellow
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(240, 255, 240) 'honeydew
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 105, 180) 'hotpink
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(205, 92, 92) 'indianred
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(75, 0, 130) 'indigo
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 255, 240) 'ivory
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(240, 230, 140) 'khaki
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(230, 230, 250) 'lavender
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 240, 245) 'lavenderblush
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(124, 252, 0) 'lawngreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 250, 205) 'lemonchiffon
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(173, 216, 230) 'lightblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(240, 128, 128) 'lightcoral
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(224, 255, 255) 'lightcyan
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(250, 250, 210) 'lightgoldenrodyellow
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(211, 211, 211) 'lightgray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(144, 238, 144) 'lightgreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(211, 211, 211) 'lightgrey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 182, 193) 'lightpink
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 160, 122) 'lightsalmon
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(32, 178, 170) 'lightseagreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(135, 206, 250) 'lightskyblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(119, 136, 153) 'lightslategray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(119, 136, 153) 'lightslategrey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(176, 196, 222) 'lightsteelblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 255, 224) 'lightyellow
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 255, 0) 'lime
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(50, 205, 50) 'limegreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(250, 240, 230) 'linen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 0, 255) 'magenta
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(128, 0, 0) 'maroon
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(102, 205, 170) 'mediumaquamarine
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 0, 205) 'mediumblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(186, 85, 211) 'mediumorchid
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(147, 112, 219) 'mediumpurple
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(60, 179, 113) 'mediumseagreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(123, 104, 238) 'mediumslateblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 250, 154) 'mediumspringgreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(72, 209, 204) 'mediumturquoise
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(199, 21, 133) 'mediumvioletred
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(25, 25, 112) 'midnightblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(245, 255, 250) 'mintcream
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 228, 225) 'mistyrose
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 228, 181) 'moccasin
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 222, 173) 'navajowhite
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 0, 128) 'navy
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(253, 245, 230) 'oldlace
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(128, 128, 0) 'olive
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(107, 142, 35) 'olivedrab
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 165, 0) 'orange
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 69, 0) 'orangered
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(218, 112, 214) 'orchid
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(238, 232, 170) 'palegoldenrod
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(152, 251, 152) 'palegreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(175, 238, 238) 'paleturquoise
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(219, 112, 147) 'palevioletred
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 239, 213) 'papayawhip
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 218, 185) 'peachpuff
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(205, 133, 63) 'peru
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 192, 203) 'pink
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(221, 160, 221) 'plum
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(176, 224, 230) 'powderblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(128, 0, 128) 'purple
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 0, 0) 'red
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(188, 143, 143) 'rosybrown
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(65, 105, 225) 'royalblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(139, 69, 19) 'saddlebrown
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(250, 128, 114) 'salmon
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(244, 164, 96) 'sandybrown
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(46, 139, 87) 'seagreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 245, 238) 'seashell
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(160, 82, 45) 'sienna
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(192, 192, 192) 'silver
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(135, 206, 235) 'skyblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(106, 90, 205) 'slateblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(112, 128, 144) 'slategray
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(112, 128, 144) 'slategrey
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 250, 250) 'snow
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 255, 127) 'springgreen
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(70, 130, 180) 'steelblue
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(210, 180, 140) 'tan
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(0, 128, 128) 'teal
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(216, 191, 216) 'thistle
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 99, 71) 'tomato
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(64, 224, 208) 'turquoise
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(238, 130, 238) 'violet
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(245, 222, 179) 'wheat
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 255, 255) 'white
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(245, 245, 245) 'whitesmoke
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(255, 255, 0) 'yellow
+        iColor = iColor + 1 : RGBColors(iColor) = RGB(154, 205, 50) 'yellowgreen
         GetPalette = NoColors
     End Function
 
@@ -1524,7 +1522,7 @@ Fehler:
         '*** reale Schriftgroesse
         '** Breiten- und Hoehenentsprechung
         Dim CharSize As Double
-        Dim CharWidth, CharHeigth As Double
+        Dim CharWidth, CharHeight As Double
 
         If m_Fr = 0 Then
             Exit Function
@@ -1533,9 +1531,9 @@ Fehler:
             If (m_ViewBoxXmax - m_ViewBoxXmin = 0 Or m_ViewBoxYmax - m_ViewBoxYmin = 0) Then Exit Function
 
             CharWidth = (m_WidthCM / (m_ViewBoxXmax - m_ViewBoxXmin)) * C_TwipsPerCm / VB6.TwipsPerPixelX
-            CharHeigth = (m_HeightCM / (m_ViewBoxYmax - m_ViewBoxYmin)) * C_TwipsPerCm / VB6.TwipsPerPixelY
+            CharHeight = (m_HeightCM / (m_ViewBoxYmax - m_ViewBoxYmin)) * C_TwipsPerCm / VB6.TwipsPerPixelY
 
-            CharSize = Math.Sqrt(CharWidth ^ 2 + CharHeigth ^ 2) * FontSizem / 2
+            CharSize = Math.Sqrt(CharWidth ^ 2 + CharHeight ^ 2) * FontSizem / 2
             pFontSizePt = Int(CharSize)
         End If
     End Function
@@ -1587,7 +1585,7 @@ Fehler:
         ' divides by 1.5 times the default stroke width, and truncates with Int. Returns 0 when no
         ' file is open or the view box has no extent. Example: 10 cm over 100 units in both axes
         ' gives 0.1414; w = 20 and m_StrokeWidth = 0.68 give 2.83 / 1.02 = 2.77, returned as 2.
-        Dim CharWidth, CharHeigth As Double
+        Dim dScaleX, dScaleY As Double
 
         If m_Fr = 0 Then
             Exit Function
@@ -1596,11 +1594,11 @@ Fehler:
 
             If (m_ViewBoxXmax - m_ViewBoxXmin = 0 Or m_ViewBoxYmax - m_ViewBoxYmin = 0) Then Exit Function
 
-            CharWidth = m_WidthCM / (m_ViewBoxXmax - m_ViewBoxXmin)
+            dScaleX = m_WidthCM / (m_ViewBoxXmax - m_ViewBoxXmin)
 
-            CharHeigth = m_HeightCM / (m_ViewBoxYmax - m_ViewBoxYmin)
+            dScaleY = m_HeightCM / (m_ViewBoxYmax - m_ViewBoxYmin)
 
-            SVGStrokeWidth = Int(Math.Sqrt(CharWidth ^ 2 + CharHeigth ^ 2) * w / (1.5 * m_StrokeWidth))
+            SVGStrokeWidth = Int(Math.Sqrt(dScaleX ^ 2 + dScaleY ^ 2) * w / (1.5 * m_StrokeWidth))
         End If
     End Function
 

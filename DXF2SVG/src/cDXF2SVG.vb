@@ -125,7 +125,6 @@ Public Class cDXF2SVG
     Private Sub WriteElements(ByRef Elem() As DXFElem, ByRef mMat2D(,) As Double, Optional ByRef sBlockName As String = "", Optional ByRef BlockColor As Short = -1)
         ' crea una pline per oggetto ( no spessore )
         On Error Resume Next
-        Dim sib As String
         Dim i As Integer
         Dim j As Integer
         Dim px() As Double
@@ -140,9 +139,7 @@ Public Class cDXF2SVG
         Dim s As String
         Dim y1 As Double
         Dim mRot2d(,) As Double
-        Dim myscalex As Double
-        Dim myscaley As Double
-        Dim ix As Short
+        Dim nDone As Short
         Dim mMoveTMP(,) As Double
         Dim w As Double
         Dim xlin As Double
@@ -153,19 +150,16 @@ Public Class cDXF2SVG
         Dim scx As Double
         Dim scy As Double
         Dim BlockOK As Boolean
-        Dim i1 As Short
 
 
         For i = 1 To UBound(Elem)
             w = 0
             ' disegno il layer voluto se specificato
-            i1 = Elem(i).Color
-            Color = AcadRGBColor(i1)
+            Color = AcadRGBColor(Elem(i).Color)
             Tipo = Elem(i).Tipo
             If (Len(sBlockName)) Then
                 ' vuol dire che sto disegnando un BLOCK
-                sib = Elem(i).Block
-                If sib <> sBlockName Then
+                If Elem(i).Block <> sBlockName Then
                     ' se non e' lo stesso block NON disegno l'entita'
                     ' prendo il successivo
                     GoTo nextElem
@@ -308,16 +302,14 @@ Public Class cDXF2SVG
                     ' then rotation about it, then the move from the base point to the insertion
                     ' point, and finally the combination with the current matrix. Changing the
                     ' order changes where the block contents land.
-                    ix = 0
+                    nDone = 0
                     ' va applicato alla trasf corrente
                     oldmatrix = VB6.CopyArray(mMat2D)
                     xlin = x
                     ylin = y
                     r = Elem(i).Angle
-                    myscalex = Elem(i).ScaleX
-                    myscaley = Elem(i).ScaleY
-                    scx = myscalex
-                    scy = myscaley
+                    scx = Elem(i).ScaleX
+                    scy = Elem(i).ScaleY
                     ' A missing scale (code 41 or 42 absent, read as 0) counts as 1.
                     If scx = 0 Then
                         scx = 1
@@ -330,29 +322,29 @@ Public Class cDXF2SVG
                     Call oMath.MATidn(mMoveTMP)
                     If scx <> 1 Or scy <> 1 Then
                         ReDim mRot2d(3, 3)
-                        oMath.Scale2dMat(scx, scy, oldx, oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        oMath.Scale2dMat(scx, scy, oldx, oldy, nDone, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, nDone)
                         ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
+                        oMath.MATputRes(mMoveTMP, nDone)
                     End If
                     ' Blocks whose names start with * are never rotated here.
                     If r <> 0 And Not BlockOK Then
                         ' ruota il DXF intorno all'inserimento del BLOCK
                         ReDim mRot2d(3, 3)
-                        oMath.Rot2dMat(r, oldx, oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        oMath.Rot2dMat(r, oldx, oldy, nDone, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, nDone)
                         ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
+                        oMath.MATputRes(mMoveTMP, nDone)
                     End If
                     If xlin <> oldx Or ylin <> oldy Then
                         ReDim mRot2d(3, 3)
-                        oMath.Move2dMat(xlin - oldx, ylin - oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        oMath.Move2dMat(xlin - oldx, ylin - oldy, nDone, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, nDone)
                         ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
+                        oMath.MATputRes(mMoveTMP, nDone)
                     End If
-                    oMath.MATmul(mMoveTMP, mMat2D, ix)
-                    oMath.MATputRes(mMat2D, ix)
+                    oMath.MATmul(mMoveTMP, mMat2D, nDone)
+                    oMath.MATputRes(mMat2D, nDone)
                     InsertPath.Add(s)
                     Call WriteElements(memBLK, mMat2D, s, Elem(i).Color)
                     ' WriteElements uses On Error Resume Next, so a failure in the nested walk
@@ -381,7 +373,6 @@ nextElem:
     ''' </summary>
     Private Sub CalcBorders(ByRef Elem() As DXFElem, ByRef mMat2D(,) As Double, Optional ByRef sBlockName As String = "")
         ' calcola gli estremi del disegno
-        Dim sib As String
         Dim i As Integer
         Dim j As Integer
         Dim px() As Double
@@ -395,9 +386,7 @@ nextElem:
         Dim s As String
         Dim y1 As Double
         Dim mRot2d(,) As Double
-        Dim myscalex As Double
-        Dim myscaley As Double
-        Dim ix As Short
+        Dim nDone As Short
         Dim mMoveTMP(,) As Double
         Dim xlin As Double
         Dim ylin As Double
@@ -415,8 +404,7 @@ nextElem:
             Tipo = Elem(i).Tipo
             If (Len(sBlockName)) Then
                 ' vuol dire che sto disegnando un BLOCK
-                sib = Elem(i).Block
-                If sib <> sBlockName Then
+                If Elem(i).Block <> sBlockName Then
                     ' se non e' lo stesso block NON disegno l'entita'
                     ' prendo il successivo
                     GoTo nextElem
@@ -543,16 +531,13 @@ nextElem:
                         x = Elem(i).Vert(2).x
                         y = Elem(i).Vert(2).y
                     End If
-                    ix = 0
+                    nDone = 0
                     oldmatrix = VB6.CopyArray(mMat2D)
                     xlin = x
                     ylin = y
                     r = Elem(i).Angle
-                    myscalex = Elem(i).ScaleX
-                    myscaley = Elem(i).ScaleY
-
-                    scx = myscalex
-                    scy = myscaley
+                    scx = Elem(i).ScaleX
+                    scy = Elem(i).ScaleY
                     If scx = 0 Then
                         scx = 1
                     End If
@@ -564,28 +549,28 @@ nextElem:
                     Call oMath.MATidn(mMoveTMP)
                     If scx <> 1 Or scy <> 1 Then
                         ReDim mRot2d(3, 3)
-                        oMath.Scale2dMat(scx, scy, oldx, oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        oMath.Scale2dMat(scx, scy, oldx, oldy, nDone, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, nDone)
                         ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
+                        oMath.MATputRes(mMoveTMP, nDone)
                     End If
                     If r <> 0 And Not BlockOK Then
                         ' ruota il DXF intorno all'inserimento del BLOCK
                         ReDim mRot2d(3, 3)
-                        oMath.Rot2dMat(r, oldx, oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        oMath.Rot2dMat(r, oldx, oldy, nDone, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, nDone)
                         ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
+                        oMath.MATputRes(mMoveTMP, nDone)
                     End If
                     If xlin <> oldx Or ylin <> oldy Then
                         ReDim mRot2d(3, 3)
-                        oMath.Move2dMat(xlin - oldx, ylin - oldy, ix, mRot2d)
-                        oMath.MATmul(mMoveTMP, mRot2d, ix)
+                        oMath.Move2dMat(xlin - oldx, ylin - oldy, nDone, mRot2d)
+                        oMath.MATmul(mMoveTMP, mRot2d, nDone)
                         ' aggiunge alla trasf solo se MD <> MS
-                        oMath.MATputRes(mMoveTMP, ix)
+                        oMath.MATputRes(mMoveTMP, nDone)
                     End If
-                    oMath.MATmul(mMoveTMP, mMat2D, ix)
-                    oMath.MATputRes(mMat2D, ix)
+                    oMath.MATmul(mMoveTMP, mMat2D, nDone)
+                    oMath.MATputRes(mMat2D, nDone)
                     InsertPath.Add(s)
                     ' CalcBorders has no error handler, so Finally keeps InsertPath balanced if
                     ' the nested walk throws.
@@ -637,7 +622,7 @@ L0:
     ''' before use, so slot 0 stays empty and entries run 1..count. iv is the last vertex index, and
     ''' Vert(0..iv) is copied.
     ''' </summary>
-    Private Sub WriteObj(ByRef status As Short, ByRef iv As Short, ByRef Vert() As Coord, ByRef flag As Short, ByRef Layer As String, ByRef Col As Short, ByRef Text As String, ByRef Angle As Double, ByRef TextHeight As Double, ByRef Block As String, ByRef TextAttrib As String, ByRef Ang2 As Double, ByRef ScaleX As Double, ByRef ScaleY As Double, ByRef pStartW As Double, ByRef pEndW As Double)
+    Private Sub WriteObj(ByRef Tipo As Short, ByRef iv As Short, ByRef Vert() As Coord, ByRef flag As Short, ByRef Layer As String, ByRef Col As Short, ByRef Text As String, ByRef Angle As Double, ByRef TextHeight As Double, ByRef Block As String, ByRef TextAttrib As String, ByRef Ang2 As Double, ByRef ScaleX As Double, ByRef ScaleY As Double, ByRef pStartW As Double, ByRef pEndW As Double)
         Dim index As Integer
         Dim ix As Integer
         If Len(Block) = 0 Then
@@ -646,7 +631,7 @@ L0:
             ReDim Preserve memDXF(index)
             ReDim memDXF(index).Vert(iv)
             memDXF(index).VertexCount = iv
-            memDXF(index).Tipo = status
+            memDXF(index).Tipo = Tipo
             memDXF(index).flag = flag
             memDXF(index).Layer = Layer
             memDXF(index).Text = Text
@@ -677,7 +662,7 @@ L0:
             ReDim Preserve memBLK(index)
             ReDim memBLK(index).Vert(iv)
             memBLK(index).VertexCount = iv
-            memBLK(index).Tipo = status
+            memBLK(index).Tipo = Tipo
             memBLK(index).flag = flag
             memBLK(index).Layer = Layer
             memBLK(index).Text = Text
@@ -1259,10 +1244,10 @@ L0:
         '** legge un file DXF e poi lo salva SVG
         Dim FI As Short
         Dim FinOp As Short
-        Dim v1 As Short
+        Dim flag As Short
         Dim cod As Short
         Dim Tipo As Short
-        Dim v0 As Short
+        Dim iv As Short
         Dim sVal As String = ""
         Dim Layer As String = ""
         Dim Ptmp() As Coord
@@ -1319,11 +1304,11 @@ L0:
             If sVal = "EOF" Then
                 Exit Do
             End If
-            ' $EXTMIN leaves v0 at -1, so its point goes to Ptmp(0). $EXTMAX does not reset v0, so
+            ' $EXTMIN leaves iv at -1, so its point goes to Ptmp(0). $EXTMAX does not reset iv, so
             ' its point lands in Ptmp(1). When the $EXTMAX Y value arrives, both points become the
             ' drawing extents and fLim skips CalcBorders.
             If cod = 9 And sVal = "$EXTMIN" Then
-                v0 = -1
+                iv = -1
                 Tipo = 25
                 GoTo nextline
             ElseIf cod = 9 And sVal = "$EXTMAX" Then
@@ -1338,22 +1323,22 @@ L0:
                 ' The record collected since the previous group 0 is written here, before the new
                 ' group 0 below changes Tipo. Nothing is written while vertices are still expected
                 ' (fClosed), while no record type is pending (0), inside a BLOCK header (8), at a
-                ' VERTEX record, or before any coordinate has been read (v0 = -1). SEQEND always
+                ' VERTEX record, or before any coordinate has been read (iv = -1). SEQEND always
                 ' writes once at least one point exists.
-                If (Not fClosed And (cod = 0 And Tipo <> 0 And Tipo <> 8 And sVal <> "VERTEX" And v0 >= 0)) Or (sVal = "SEQEND" And v0 >= 0) Then
+                If (Not fClosed And (cod = 0 And Tipo <> 0 And Tipo <> 8 And sVal <> "VERTEX" And iv >= 0)) Or (sVal = "SEQEND" And iv >= 0) Then
                     ' Colour 256 is resolved to the layer's colour while reading. This only works
                     ' if the LAYER table was read earlier. An unknown layer gives 0.
                     If Col = 256 Then
                         Col = GetLayerColor(Layer)
                     End If
-                    Call WriteObj(Tipo, v0, Ptmp, v1, Layer, Col, Text, Angle, TextHeight, Block, TextAttrib, Ang2, ScaleX, ScaleY, pStartW, pEndW)
+                    Call WriteObj(Tipo, iv, Ptmp, flag, Layer, Col, Text, Angle, TextHeight, Block, TextAttrib, Ang2, ScaleX, ScaleY, pStartW, pEndW)
 
                     ' All collected fields are cleared after each write. Block is kept, so
                     ' entities stay in the current block until ENDBLK.
                     ReDim Ptmp(50)
-                    v0 = -1
+                    iv = -1
                     Tipo = 0
-                    v1 = 0
+                    flag = 0
                     Col = 0
                     Text = ""
                     Layer = ""
@@ -1378,10 +1363,10 @@ L0:
 
             If cod = 0 Then
                 If sVal = "LINE" Then
-                    v0 = -1
+                    iv = -1
                     Tipo = 1
                 ElseIf sVal = "SOLID" Then
-                    v0 = -1
+                    iv = -1
                     Tipo = 2
                 ElseIf sVal = "POLYLINE" Then
                     ' This loop reads the POLYLINE header straight through to the first VERTEX. It
@@ -1406,29 +1391,29 @@ L0:
                         ' Bit 1 of this flag marks a closed polyline; WriteElements then repeats
                         ' the first point at the end.
                         If cod = 70 Then
-                            v1 = Val(sVal)
+                            flag = Val(sVal)
                         End If
                     Loop Until sVal = "VERTEX"
                     Tipo = 3
-                    ' Resetting v0 makes the vertices start at Ptmp(0).
-                    v0 = -1
+                    ' Resetting iv makes the vertices start at Ptmp(0).
+                    iv = -1
                     GoTo nextline
                 ElseIf sVal = "SPLINE" Then
                     Tipo = 3
-                    v0 = -1
+                    iv = -1
                     GoTo nextline
                 ElseIf sVal = "TEXT" Then
-                    v0 = -1
+                    iv = -1
                     Tipo = 4
                 ElseIf sVal = "CIRCLE" Then
                     Tipo = 5
-                    v0 = -1
+                    iv = -1
                 ElseIf sVal = "ARC" Then
                     Tipo = 6
-                    v0 = -1
+                    iv = -1
                 ElseIf sVal = "LAYER" Then
                     Tipo = 9
-                    v0 = -1
+                    iv = -1
                 ElseIf sVal = "BLOCK" Then
                     Tipo = 8
                 ElseIf sVal = "INSERT" Or sVal = "DIMENSION" Then
@@ -1471,17 +1456,17 @@ L0:
                 Else
                     ' Each X code (10 to 19) opens a new point, and the Y and Z codes fill the
                     ' newest one. Example: LINE with 10, 20, 11, 21 fills Ptmp(0) and Ptmp(1) and
-                    ' leaves v0 = 1. Ptmp grows past its first 51 slots when needed.
-                    v0 = v0 + 1
-                    If UBound(Ptmp) < v0 Then ReDim Preserve Ptmp(v0)
-                    Ptmp(v0).x = Val(sVal)
+                    ' leaves iv = 1. Ptmp grows past its first 51 slots when needed.
+                    iv = iv + 1
+                    If UBound(Ptmp) < iv Then ReDim Preserve Ptmp(iv)
+                    Ptmp(iv).x = Val(sVal)
                 End If
             ElseIf cod >= 20 And cod <= 29 Then
                 ' y
                 If Tipo = 8 And nBlocks <> 0 Then
                     Blocks(nBlocks).y = Val(sVal)
                 Else
-                    Ptmp(v0).y = Val(sVal)
+                    Ptmp(iv).y = Val(sVal)
                     If Tipo = 26 Then
                         fLim = True
                         Minx = Ptmp(0).x
@@ -1489,14 +1474,14 @@ L0:
                         Maxx = Ptmp(1).x
                         Maxy = Ptmp(1).y
                         Tipo = 0
-                        v0 = -1
+                        iv = -1
                         GoTo nextline
                     End If
                 End If
             ElseIf cod >= 30 And cod <= 39 Then
                 ' z
-                If v0 <> -1 Then
-                    Ptmp(v0).z = Val(sVal)
+                If iv <> -1 Then
+                    Ptmp(iv).z = Val(sVal)
                 End If
 
             ElseIf cod = 62 Then
@@ -1505,7 +1490,7 @@ L0:
                 ' vertex follows flag (POLYLINE only)
                 fClosed = (Val(sVal) = 1)
                 If fClosed Then
-                    v0 = -1
+                    iv = -1
                 End If
             ElseIf cod = 40 Then
                 TextHeight = Val(sVal)

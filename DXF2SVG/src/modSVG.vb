@@ -39,17 +39,17 @@ Module modSVG
         DocXML.LoadXml(SVGPattern)
         Dim elements As XmlNodeList = DocXML.GetElementsByTagName("pattern")
         If elements.Count > 0 Then
-            Dim xmlnode As XmlElement
-            xmlnode = CType(elements(0), XmlElement)
-            sPatternName = xmlnode.GetAttribute("id")
+            Dim patternElement As XmlElement
+            patternElement = CType(elements(0), XmlElement)
+            sPatternName = patternElement.GetAttribute("id")
             ' Val gives 0 for a missing attribute.
-            x = Val(xmlnode.GetAttribute("x"))
-            y = Val(xmlnode.GetAttribute("y"))
-            pWidth = Val(xmlnode.GetAttribute("width"))
-            pHeight = Val(xmlnode.GetAttribute("height"))
+            x = Val(patternElement.GetAttribute("x"))
+            y = Val(patternElement.GetAttribute("y"))
+            pWidth = Val(patternElement.GetAttribute("width"))
+            pHeight = Val(patternElement.GetAttribute("height"))
             ' Only the first child of the pattern is returned; a pattern without children gives "".
-            Dim patternNode As XmlNode = xmlnode.ChildNodes(0)
-            If patternNode Is Nothing Then sSvgPat = "" Else sSvgPat = patternNode.OuterXml.ToString
+            Dim patternNode As XmlNode = patternElement.ChildNodes(0)
+            If patternNode Is Nothing Then sSvgPat = "" Else sSvgPat = patternNode.OuterXml
             Return True
         Else
             Return False
@@ -76,11 +76,11 @@ ErrExit:
         If sSVGFile <> sGivenFile Then DeleteFile(sSVGFile)
         Dim svgList As XmlNodeList = DocXML.GetElementsByTagName("svg")
         If svgList.Count > 0 Then
-            Dim xmlnode As XmlElement = CType(svgList(0), XmlElement)
-            svgList = xmlnode.GetElementsByTagName("defs")
+            Dim element As XmlElement = CType(svgList(0), XmlElement)
+            svgList = element.GetElementsByTagName("defs")
             If svgList.Count > 0 Then
-                xmlnode = CType(svgList(0), XmlElement)
-                svgList = xmlnode.GetElementsByTagName("pattern")
+                element = CType(svgList(0), XmlElement)
+                svgList = element.GetElementsByTagName("pattern")
                 Dim i As Integer
                 ' Both arrays are 1-based, and index 0 is unused. sDefsIds(i) stays Nothing when a
                 ' pattern cannot be read. Only the first defs element is scanned, at any depth.
