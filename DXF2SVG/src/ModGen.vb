@@ -54,15 +54,14 @@ errFnexist:
             Exit Function
         End If
 
-        On Error GoTo Gaga1
+        On Error GoTo errIsDirectory
         sAttr = GetAttr(sDir)
-        ' 16 is the directory attribute bit.
-        If (sAttr And 16) = 16 Then
+        If (sAttr And FileAttribute.Directory) = FileAttribute.Directory Then
             IsDirectory = True
         End If
         Exit Function
 
-Gaga1:
+errIsDirectory:
         IsDirectory = False
     End Function
 
@@ -174,9 +173,9 @@ Gaga1:
                 If i > 0 Then
                     If i > 1 Then s1 = Left(k, i - 1)
 
-                    Dim sRight As Integer
-                    sRight = i + Len(apo) - 1
-                    If sRight < Len(k) Then s2 = Right$(k, Len(k) - sRight)
+                    Dim iMatchEnd As Integer
+                    iMatchEnd = i + Len(apo) - 1
+                    If iMatchEnd < Len(k) Then s2 = Right$(k, Len(k) - iMatchEnd)
 
                     k = s1 & se & s2
                     s1 = vbNullString
@@ -538,14 +537,14 @@ Gaga1:
         On Error Resume Next
 
 
-        ' Slot 0 is never used; DeleteProgamTempFiles deletes from index 1.
+        ' Slot 0 is never used; DeleteProgramTempFiles deletes from index 1.
         ReDim Preserve TempFilePaths(UBound(TempFilePaths) + 1)
         TempFilePaths(UBound(TempFilePaths)) = sFile
 
 
     End Sub
 
-    Public Sub DeleteProgamTempFiles()
+    Public Sub DeleteProgramTempFiles()
 
         On Error Resume Next
         Dim ubd As Integer
@@ -571,7 +570,7 @@ Gaga1:
         Dim sFile As String = System.IO.Path.GetTempFileName()
         Dim FileName As String = System.IO.Path.GetFileName(sFile)
         ' The file created here and the name returned, in PathName, are both kept for
-        ' DeleteProgamTempFiles.
+        ' DeleteProgramTempFiles.
         AddToTempFiles(sFile)
         sFile = System.IO.Path.Combine(DeNormalizePath(PathName), FileName)
         If Prefix <> String.Empty Then

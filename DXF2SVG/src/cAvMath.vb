@@ -225,7 +225,7 @@ Friend Class cAvMath
     ''' tangent points the one nearer to it is returned. A point on the circle is returned as its
     ''' own tangent point.
     ''' </summary>
-    Public Sub TangetFromPointToCircle(ByRef x As Double, ByRef y As Double, ByRef x0 As Double, ByRef y0 As Double, ByRef aR As Double, ByRef bR As Double, ByRef NewX As Double, ByRef NewY As Double, ByRef tangDn As Short)
+    Public Sub TangentFromPointToCircle(ByRef x As Double, ByRef y As Double, ByRef x0 As Double, ByRef y0 As Double, ByRef aR As Double, ByRef bR As Double, ByRef NewX As Double, ByRef NewY As Double, ByRef tangDn As Short)
         Dim x1 As Double
         tangDn = 0
         Dim AR1, dist As Double
@@ -353,8 +353,8 @@ Friend Class cAvMath
         Dim xx1, yy1 As Double
         Dim xx2, yy2 As Double
         Dim xx3, yy3 As Double
-        Dim Oweikmeno, Omeskox As Double
-        Dim omoir As Double
+        Dim denominator, yCentre As Double
+        Dim xCentre As Double
         Dim vert1 As Short
         If FnZero(x1 - x2) = 1 And FnZero(x1 - x3) = 1 Then Exit Function
         If FnZero(y1 - y2) = 1 And FnZero(y1 - y3) = 1 Then Exit Function
@@ -376,28 +376,28 @@ Friend Class cAvMath
         xx3 = x3
         yy3 = y3
         ' Subtracting the circle equation at point 2 from those at points 1 and 3 gives two linear
-        ' equations. Eliminating x leaves the centre's y as Omeskox over Oweikmeno, which is 8 / 8
+        ' equations. Eliminating x leaves the centre's y as yCentre over denominator, which is 8 / 8
         ' = 1 in the example.
-        Omeskox = (xx1 ^ 2 - xx2 ^ 2 + yy1 ^ 2 - yy2 ^ 2) * (xx3 - xx2)
-        Omeskox = Omeskox - (xx3 ^ 2 - xx2 ^ 2 + yy3 ^ 2 - yy2 ^ 2) * (xx1 - xx2)
-        Oweikmeno = 2 * ((yy1 - yy2) * (xx3 - xx2) - (yy3 - yy2) * (xx1 - xx2))
+        yCentre = (xx1 ^ 2 - xx2 ^ 2 + yy1 ^ 2 - yy2 ^ 2) * (xx3 - xx2)
+        yCentre = yCentre - (xx3 ^ 2 - xx2 ^ 2 + yy3 ^ 2 - yy2 ^ 2) * (xx1 - xx2)
+        denominator = 2 * ((yy1 - yy2) * (xx3 - xx2) - (yy3 - yy2) * (xx1 - xx2))
         ' A zero denominator means the points are collinear. The jump skips the success
         ' assignment, so the result is False.
-        If Oweikmeno <> 0.0# Then
-            Omeskox = Omeskox / Oweikmeno
+        If denominator <> 0.0# Then
+            yCentre = yCentre / denominator
         Else
             GoTo 333
         End If
         ' Back-substitution gives x: (-4 - 0) / (2 * (0 - 2)) = 1 in the example.
-        omoir = xx1 ^ 2 - xx2 ^ 2 + yy1 ^ 2 - yy2 ^ 2 - 2 * Omeskox * (yy1 - yy2)
-        Oweikmeno = 2 * (xx1 - xx2)
-        If Oweikmeno <> 0.0# Then
-            omoir = omoir / Oweikmeno
+        xCentre = xx1 ^ 2 - xx2 ^ 2 + yy1 ^ 2 - yy2 ^ 2 - 2 * yCentre * (yy1 - yy2)
+        denominator = 2 * (xx1 - xx2)
+        If denominator <> 0.0# Then
+            xCentre = xCentre / denominator
         Else
             GoTo 333
         End If
-        Xc = omoir
-        Yc = Omeskox
+        Xc = xCentre
+        Yc = yCentre
         Distance(x1, y1, Xc, Yc, R)
         If Not (R = 0.0#) Then CircleFromThreePoints = True
 333:
@@ -2563,7 +2563,7 @@ L0:
     ''' Returns 1 when the start of line a touches either end of line b, 2 when its end does, and 0
     ''' when neither does, within 0.0001.
     ''' </summary>
-    Private Function HasSamelPoint(ByRef xa1 As Double, ByRef ya1 As Double, ByRef xa2 As Double, ByRef ya2 As Double, ByRef xb1 As Double, ByRef yb1 As Double, ByRef xb2 As Double, ByRef yb2 As Double) As Integer
+    Private Function HasSamePoint(ByRef xa1 As Double, ByRef ya1 As Double, ByRef xa2 As Double, ByRef ya2 As Double, ByRef xb1 As Double, ByRef yb1 As Double, ByRef xb2 As Double, ByRef yb2 As Double) As Integer
         If IsSamePoint(xa1, ya1, xb1, yb1) = True Then Return 1
         If IsSamePoint(xa2, ya2, xb1, yb1) = True Then Return 2
         If IsSamePoint(xa1, ya1, xb2, yb2) = True Then Return 1
@@ -2591,7 +2591,7 @@ L0:
 kl66:
         jj = j1 + 1
         While jj <= ua
-            ii = HasSamelPoint(x1(jj), y1(jj), x2(jj), y2(jj), x1(j1), y1(j1), x2(j1), y2(j1))
+            ii = HasSamePoint(x1(jj), y1(jj), x2(jj), y2(jj), x1(j1), y1(j1), x2(j1), y2(j1))
             If ii Then
                 If jj <> j1 + 1 Then
                     If ii = 1 Then
