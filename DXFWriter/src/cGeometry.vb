@@ -18,12 +18,12 @@ Friend Class cGeometry
     ''' <summary>
     ''' Cuts parallel lines, Angle degrees from +x and Distance apart, at the edges of the boundary
     ''' xV(1..n), yV(1..n), closed from n back to 1. The first line lies one Distance past the corner
-    ''' of the bounding box that comes first across the lines. AddOutsideHatch = 1 keeps the parts
+    ''' of the bounding box that comes first across the lines. InsideHatch = 1 keeps the parts
     ''' inside the boundary, 0 the parts outside it but inside its bounding box. Mask ("1" keep, "0"
     ''' leave out, repeated) picks the successive lines; AddBorder = 1 adds the edges. The arrays are
     ''' filled from index 1 with z = 0, and the count is returned.
     ''' </summary>
-    Public Function GetHatchBlockLines(ByRef xV() As Double, ByRef yV() As Double, ByVal Distance As Double, ByVal Angle As Double, ByVal AddOutsideHatch As Short, ByVal AddBorder As Short, ByVal Mask As String, ByRef xLines() As Double, ByRef yLines() As Double, ByRef zLines() As Double, ByRef xEnds() As Double, ByRef yEnds() As Double, ByRef zEnds() As Double) As Integer
+    Public Function GetHatchBlockLines(ByRef xV() As Double, ByRef yV() As Double, ByVal Distance As Double, ByVal Angle As Double, ByVal InsideHatch As Short, ByVal AddBorder As Short, ByVal Mask As String, ByRef xLines() As Double, ByRef yLines() As Double, ByRef zLines() As Double, ByRef xEnds() As Double, ByRef yEnds() As Double, ByRef zEnds() As Double) As Integer
         Dim i, j, k, m, n, nLine, c As Integer
         Dim ca, sa, p, t, pMin, pMax, tMin, tMax, xn, yn As Double
         Dim Minx, Miny, Maxx, Maxy As Double
@@ -91,7 +91,7 @@ Friend Class cGeometry
             Next
             ' Inside parts run from crossing 1 to 2, 3 to 4, ...; outside parts from the start to
             ' crossing 1, 2 to 3, ..., m to the end.
-            For k = AddOutsideHatch To m - AddOutsideHatch Step 2
+            For k = InsideHatch To m - InsideHatch Step 2
                 If Not IsSamePoint(xC(k), yC(k), xC(k + 1), yC(k + 1)) Then
                     c = c + 1
                     ReDim Preserve xLines(c), yLines(c), zLines(c), xEnds(c), yEnds(c), zEnds(c)

@@ -137,7 +137,7 @@
             dtsz = DimTickSize
             doff = DimOutExtLines
             diff = DimInExtLines
-            dtfont = DimFontIndex
+            DtFont = DimFontIndex
             dtextheight = DimTextHeight
             ddecimal = DimDecimalNum
             dtext = DimDefText
@@ -145,7 +145,7 @@
             darrowtype = DimArrowType
 
             ' DimScale has no public setter, so it stays at the 1 set in the constructor.
-            sDxf = hDim.PutDimension(LineType, x1, y1, x2, y2, Distance, DirX, DirY, tDist, tDimDist, DtAngle, tPts, DimScale, DtAbove, DtHorizontal, dasz, dtsz, doff, diff, dtextheight, ddecimal, dtext, dfactor, darrowtype, DtVertical, dtfont)
+            sDxf = hDim.PutDimension(LineType, x1, y1, x2, y2, Distance, DirX, DirY, tDist, tDimDist, DtAngle, tPts, DimScale, DtAbove, DtHorizontal, dasz, dtsz, doff, diff, dtextheight, ddecimal, dtext, dfactor, darrowtype, DtVertical, DtFont)
 
             'Build-up Bounds
             m_DimensionObjects = hDim.m_count
@@ -195,7 +195,7 @@
         DimTickSize = 0.1
         DimOutExtLines = 0.1
         DimInExtLines = 0.2
-        DimFontIndex = False
+        DimFontIndex = 0
         DimTextHeight = 0.2
         DimDecimalNum = 2
         DimDefText = ""

@@ -103,10 +103,10 @@ Option Explicit On
 
             Dim xLines() As Double = Nothing, yLines() As Double = Nothing, zLines() As Double = Nothing, xEnds() As Double = Nothing, yEnds() As Double = Nothing, zEnds() As Double = Nothing
 
-            ' The flag is inverted: it is 1 when Outside is False and 0 when Outside is True.
-            Dim AddOutsideHatch As Short
+            ' 1 keeps the parts inside the boundary; Outside = True gives 0, the parts outside it.
+            Dim InsideHatch As Short
             If Outside = False Then
-                AddOutsideHatch = 1
+                InsideHatch = 1
             End If
 
             Dim AddBorder As Short
@@ -125,11 +125,11 @@ Option Explicit On
             'Call Calculator Functions
             hGeometry = New cGeometry
 
-            'Outside-Hatch on/off = AddOutsideHatch
+            'Inside-Hatch on/off = InsideHatch
             'Border/Around on/off = AddBorder
             'Draw Objects linethrough = True, actually False all conectors
             '(Not False) = True
-            m_HatchObjects = hGeometry.GetHatchBlockLines(xV, yV, Distance, Angle, AddOutsideHatch, AddBorder, Mask, xLines, yLines, zLines, xEnds, yEnds, zEnds)
+            m_HatchObjects = hGeometry.GetHatchBlockLines(xV, yV, Distance, Angle, InsideHatch, AddBorder, Mask, xLines, yLines, zLines, xEnds, yEnds, zEnds)
             ' When GetHatchBlockLines reports no lines the result is Nothing, even if Αround is
             ' set.
             If m_HatchObjects > 0 Then
